@@ -1,4 +1,4 @@
-Imports System.Windows.Forms
+﻿Imports System.Windows.Forms
 
 ''' <summary>
 ''' ComboBox that paints its own skin. CurMS records hover or drop-down state so OnPaint can choose
@@ -49,7 +49,7 @@ Public Class CeComboBox
                     g2.DrawImage(My.Resources.CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
                     g2.DrawImage(My.Resources.CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
                     ' Centers the 3px-high arrow vertically. A height of 21 gives y = 9.
-                    g2.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3) ' Ajouter la flèche baissée
+                    g2.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3) ' Ajouter la flèche baissée
                     Try
                         ' A failure while drawing the text is swallowed, so the skin still shows
                         ' without a caption.
@@ -61,7 +61,7 @@ Public Class CeComboBox
                     g2.DrawImage(My.Resources.L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
                     g2.DrawImage(My.Resources.M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
                     g2.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
-                    g2.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3)
+                    g2.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3)
                     Try
                         g2.DrawString(Me.SelectedItem, Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
                     Catch ex As Exception
@@ -101,17 +101,17 @@ Public Class CeComboBox
                 g.DrawImage(My.Resources.CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
                 g.DrawImage(My.Resources.CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
                 g.DrawImage(My.Resources.CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
-                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3) ' Ajouter la flèche baissée
+                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3) ' Ajouter la flèche baissée
             ElseIf CurMS = CeComboBox.MouseState.MouseEnter Then
                 g.DrawImage(My.Resources.CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
                 g.DrawImage(My.Resources.CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
                 g.DrawImage(My.Resources.CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
-                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3) ' Ajouter la flèche baissée
+                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3) ' Ajouter la flèche baissée
             ElseIf CurMS = CeComboBox.MouseState.None Then
                 g.DrawImage(My.Resources.CCBl0, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
                 g.DrawImage(My.Resources.CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
                 g.DrawImage(My.Resources.CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
-                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3) ' Ajouter la flèche baissée
+                g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3) ' Ajouter la flèche baissée
             End If
             Try
                 g.DrawString(Me.SelectedItem, Me.Font, Brushes.Black, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
@@ -121,7 +121,7 @@ Public Class CeComboBox
             g.DrawImage(My.Resources.L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
             g.DrawImage(My.Resources.M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
             g.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
-            g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) / 2, 5, 3)
+            g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3)
             Try
                 g.DrawString(Me.SelectedItem, Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
             Catch ex As Exception

@@ -127,6 +127,21 @@ Partial Public Class DocumentsTabPanel  '边缘面板
     End Sub
 
     ''' <summary>
+    ''' 选择集变化，交给悬浮菜单（UseMM关闭时SelectChange不做任何事）
+    ''' </summary>
+    Private Sub Sc(sender As Object, e As EventArgs)
+        SelectChange(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' 图纸文件的版本号（DwgVersion的值，如AC1015为23），供版本图标使用；未保存的新图没有文件，返回0。
+    ''' </summary>
+    Private Function GetDwgVersion(ByVal doc As Document) As Int16
+        If Not doc.Name.Contains(":") Then Return 0
+        Return CShort(doc.Database.OriginalFileVersion)
+    End Function
+
+    ''' <summary>
     ''' 命令事件
     ''' </summary>
     ''' <param name="sender"></param>

@@ -1,4 +1,4 @@
-Option Explicit On
+﻿Option Explicit On
 Imports Autodesk.AutoCAD.ApplicationServices
 
 Partial Public Class DocumentsTabPanel
@@ -168,19 +168,19 @@ Partial Public Class DocumentsTabPanel
         ' Starting from XX = 0, the frames run 1, 2, 3, 2, 1, then frame 0 is shown and the timer
         ' stops.
         If XX = 6 Then
-            WorkGroup.Image = CType(Com.WG.Item(0), Image)
+            WorkGroup.Image = CType(Com.WG(0), Image)
             T.Stop()
         Else
             XX += 1
             Select Case XX
                 Case 0
-                    WorkGroup.Image = CType(Com.WG.Item(0), Image)
+                    WorkGroup.Image = CType(Com.WG(0), Image)
                 Case 1, 5
-                    WorkGroup.Image = CType(Com.WG.Item(1), Image)
+                    WorkGroup.Image = CType(Com.WG(1), Image)
                 Case 2, 4
-                    WorkGroup.Image = CType(Com.WG.Item(2), Image)
+                    WorkGroup.Image = CType(Com.WG(2), Image)
                 Case 3
-                    WorkGroup.Image = CType(Com.WG.Item(3), Image)
+                    WorkGroup.Image = CType(Com.WG(3), Image)
             End Select
         End If
     End Sub
@@ -386,6 +386,98 @@ Partial Public Class DocumentsTabPanel
         End If
 
     End Sub
+    ''' <summary>
+    ''' 读回Ining写入的设置；首次运行（尚无SHOWTHUM）时禁用工具条并显示IniApp，由它调用Ining。
+    ''' </summary>
+    Private Sub DocumentsTabPanel_Load(sender As Object, e As EventArgs) Handles Me.Load
+        Dim ReG As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\" & "AutoCAD Duotab.dll", True)
+        ' THEME（即Initialize写的Theme）首次运行时也已存在
+        Dim TH() As String = CStr(ReG.GetValue("THEME", "0,0,0,50")).Split(",")
+        Com.C_R = CSng(TH(0)) : Com.C_G = CSng(TH(1)) : Com.C_B = CSng(TH(2)) : Com.C_W = CSng(TH(3))
+        If ReG.GetValue("SHOWTHUM") Is Nothing Then
+            '首次运行
+            DocsPanels.Enabled = False
+            MenuBa.Enabled = False
+            ExtraCMD.Enabled = False
+            NeedInit = True
+        Else
+            IsShowThum = RegFlag(ReG, "SHOWTHUM", IsShowThum)
+            IsShowFileIcon = RegFlag(ReG, "SHOWICON", IsShowFileIcon)
+            ShowVer = RegFlag(ReG, "SHOWVER", ShowVer)
+            Com.UseHotKey = RegFlag(ReG, "USEHOTKEY", Com.UseHotKey)
+            IsWhite = RegFlag(ReG, "WHITE", IsWhite)
+            ShortLab = RegFlag(ReG, "ShortLab", ShortLab)
+            OneHide = RegFlag(ReG, "ONEHIDE", OneHide)
+            MidClose = RegFlag(ReG, "MidClose", MidClose)
+            HideExtension = RegFlag(ReG, "HideExtension", HideExtension)
+            HideMenu = RegFlag(ReG, "HideMenu", HideMenu)
+        End If
+        SaveBak = RegFlag(ReG, "SaveBak", SaveBak)
+        ShowMenuAni = RegFlag(ReG, "ShowMenuAni", ShowMenuAni)
+        MouseMenuMod.UseMM = RegFlag(ReG, "UseMM", MouseMenuMod.UseMM)
+        Dim ThemeIco As String = CStr(ReG.GetValue("THEMEICO", "DEFAULT"))
+        ' BACKCLR为"R,G,B"
+        Dim BC As String = CStr(ReG.GetValue("BACKCLR", ""))
+        If BC <> "" Then
+            Dim CL() As String = BC.Split(",")
+            Dim coor As Color = Color.FromArgb(CInt(CL(0)), CInt(CL(1)), CInt(CL(2)))
+            TableLayoutPanel1.BackColor = coor
+            DocsPanels.BackColor = coor
+            MenuBa.BackColor = coor
+            ExtraCMD.BackColor = coor
+            Com.BBclr = coor
+        End If
+        ReG.Close()
+
+        ' 右侧留出14px的关闭按钮
+        Com.BTpadding = New Padding(0, 0, 15, 0)
+        Dim Rd As New CeMenuStripRenderer(True)
+        DocsPanels.Renderer = Rd
+        MenuBa.Renderer = Rd
+        ExtraCMD.Renderer = Rd
+        MainMenu.DropDown.Renderer = Rd
+        Rmenu.Renderer = Rd
+        CrashFiles.Renderer = Rd
+        ExtraEdit.Renderer = Rd
+        SysDwg.Renderer = Rd
+        RemoteDisk.Renderer = Rd
+        Crashdeal.DropDown = CrashFiles
+
+        ' 文件图标取自系统关联，取不到时用空文件图标
+        For Each Ext As String In New String() {".dwg", ".dwt", ".dws", ".dxf"}
+            Try
+                Com.GetFileIcon(Ext)
+            Catch ex As Exception
+                FileIcon.Images.Add(Ext, My.Resources.NullFile)
+            End Try
+        Next
+        FileIcon.Images.Add("nullfile", My.Resources.NullFile)
+
+        IniRmenuSize = New Integer() {Rmenu.Width, Rmenu.Height}
+        LoadCrashfiles()
+        LoadExtraButton()
+        If HideMenu Then
+            MenuBa.Visible = False
+            ExtraCMD.Visible = False
+        End If
+        LoadMMSet()
+        CheckUp()
+        IniThemeICO(ThemeIco, Com.HasRecPen)
+        WorkGroup.Image = Com.WG(0)
+        If Com.UseHotKey Then Com.SetHook()
+        If NeedInit Then
+            Dim IA As New IniApp
+            IA.Show()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 开关值存为1或0，缺省时取Def。
+    ''' </summary>
+    Private Function RegFlag(ByVal ReG As Microsoft.Win32.RegistryKey, ByVal Na As String, ByVal Def As Boolean) As Boolean
+        Return CStr(ReG.GetValue(Na, IIf(Def, 1, 0))) = "1"
+    End Function
+
     Friend Sub Ining()
         ' The key must already exist, because OpenSubKey returns Nothing for a missing key.
         Dim ReG As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\" & "AutoCAD Duotab.dll", True)

@@ -17,7 +17,7 @@ Partial Public Class DocumentsTabPanel
         Public Doc As Document
         Public Thum As Bitmap
         Public Ver As Int16
-        Sub New(ByVal Doc1 As Document, ByVal Thum1 As Bitmap, ByVal Ver1 As Int16)
+        Sub New(ByVal Doc1 As Document, Optional ByVal Thum1 As Bitmap = Nothing, Optional ByVal Ver1 As Int16 = 0)
             Doc = Doc1
             Thum = Thum1
             Ver = Ver1

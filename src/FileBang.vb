@@ -1,4 +1,4 @@
-Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
+﻿Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
 Imports HostApplicationServices = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices
 
 ''' <summary>
@@ -337,9 +337,12 @@ Public Class FileBang
         End Set
     End Property
 
-    Public ReadOnly Property index As Integer
+    Public Property index As Integer
         Get
             Return Index1
         End Get
+        Set(value As Integer)
+            Index1 = value
+        End Set
     End Property
 End Class

@@ -51,7 +51,7 @@ Module MouseMenuMod
                         ' Menus are keyed by the .NET class name of the opened object. Types not
                         ' in MM_Keys share the Other menu.
                         Dim EntType As String = T.GetObject(Id, OpenMode.ForRead).GetType.Name
-                        If MM_Keys.Contains(EntType) Then
+                        If MM_Keys.Contains(EntType, StringComparer.OrdinalIgnoreCase) Then
                             EntName = EntType
                         Else
                             EntName = "Other"
@@ -123,7 +123,7 @@ Module MouseMenuMod
                         Next
 
                         ' All picked objects share one class, so the single-pick rules apply.
-                        If MM_Keys.Contains(k) Then
+                        If MM_Keys.Contains(k, StringComparer.OrdinalIgnoreCase) Then
                             EntName = k
                         Else
                             EntName = "Other"
