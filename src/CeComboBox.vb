@@ -1,4 +1,4 @@
-﻿Imports System.Windows.Forms
+Imports System.Windows.Forms
 
 ''' <summary>
 ''' ComboBox that paints its own skin. CurMS records hover or drop-down state so OnPaint can choose

@@ -1,4 +1,4 @@
-﻿Option Explicit On
+Option Explicit On
 Imports Autodesk.AutoCAD.ApplicationServices
 
 Partial Public Class DocumentsTabPanel

@@ -1,4 +1,4 @@
-﻿Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
+Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
 Imports HostApplicationServices = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices
 
 ''' <summary>
