@@ -35,7 +35,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
     Public NotInheritable Class Application
         Public Shared ReadOnly Property DocumentManager As New DocumentCollection
-        Public Shared ReadOnly Property Version As New Version(18, 0)
+        ''' <summary>The release: 18.0, AutoCAD 2010.</summary>
+        Public Shared Property Version As New Version(18, 0)
         Public Shared ReadOnly Property StatusBar As New Windows.StatusBar
         Public Shared Event QuitWillStart As EventHandler
 

@@ -86,6 +86,11 @@ Namespace Autodesk.AutoCAD
             root.CreateSubKey("Profiles\<<未命名配置>>").Close()
             If root.OpenSubKey("Profiles").GetValue("") Is Nothing Then root.CreateSubKey("Profiles").SetValue("", "<<未命名配置>>")
             root.Close()
+            ' The drawing file types, as AutoCAD's setup registers them.
+            For Each ext In {".dwg", ".dwt", ".dws", ".dxf"}
+                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(ext).SetValue("", "AutoCAD" & ext)
+                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("AutoCAD" & ext & "\DefaultIcon").SetValue("", Assembly.GetExecutingAssembly.Location & ",0")
+            Next
             Register()
             If dwgs.Count > 0 Then Application.DocumentManager.Open(dwgs(0)) Else Application.DocumentManager.Add("")
             Dim apps = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(HostApplicationServices.Current.RegistryProductRootKey & "\Applications")
