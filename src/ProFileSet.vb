@@ -43,7 +43,9 @@ Public Class ProFileSet
             Names.AddRange(PR.GetSubKeyNames)
             PR.Close()
         End If
-        If Not Names.Contains(Cur) Then Names.Add(Cur)
+        ' Key names are case-insensitive; the current one is kept as CPROFILE spells it, which CheckLoad compares.
+        Dim k As Integer = Names.FindIndex(Function(N) String.Equals(N, Cur, StringComparison.OrdinalIgnoreCase))
+        If k >= 0 Then Names(k) = Cur Else Names.Add(Cur)
         Dim NoLoad As List(Of String) = ReadNoLoad()
         For Each N As String In Names
             Dim C As New CeCheckBox

@@ -10,6 +10,13 @@ Imports AutoCAD_DuoTab
 ''' boxes are answered with Answer and their texts kept in Messages.
 ''' </summary>
 Public Module Session
+    ''' <summary>Quits the stand-in after the last test, as a user would, so nothing is left for the finalizers.</summary>
+    Public Sub [Stop]()
+        If UiThread Is Nothing Then Exit Sub
+        Ui(Sub() Host.Window.Close())
+        UiThread.Join(10000)
+    End Sub
+
     Public ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath, "duotab-" & Process.GetCurrentProcess.Id, "D:", "plans")
     Public ReadOnly Messages As New List(Of String)
     Public Answer As MsgBoxResult = MsgBoxResult.Yes
@@ -132,3 +139,15 @@ Public Module Session
         End SyncLock
     End Function
 End Module
+
+Public Class SessionFixture
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Session.Stop()
+    End Sub
+End Class
+
+<CollectionDefinition("AutoCAD")>
+Public Class AutoCADCollection
+    Implements ICollectionFixture(Of SessionFixture)
+End Class
