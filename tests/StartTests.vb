@@ -195,8 +195,8 @@ Public Class StartTests
     <Fact>
     Public Sub UpdateNotice_ShowsTheDownloadItemForANewerVersion()
         Session.Start()
-        ' tests/run points http_proxy at this port, so the update address is answered here.
-        Dim listener As New TcpListener(IPAddress.Loopback, 18765)
+        ' tests/run points http_proxy at this machine, so the update address is answered here.
+        Dim listener As New TcpListener(IPAddress.Loopback, New Uri(Environment.GetEnvironmentVariable("http_proxy")).Port)
         listener.Start()
         Dim served = Threading.Tasks.Task.Run(Sub()
                                                   Using client = listener.AcceptTcpClient(), s = client.GetStream
