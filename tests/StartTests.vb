@@ -188,6 +188,7 @@ Public Class StartTests
                    Call New DuoTab().Initialize()
                    Com.TP.Ining()
                End Sub)
+            AppKey(True).CreateSubKey("CrashDeal")
             TakeMessages()
         End Try
     End Sub
