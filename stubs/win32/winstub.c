@@ -8,6 +8,7 @@
 #include <stdint.h>
 #include <string.h>
 #include <unistd.h>
+#include <sys/mman.h>
 #include <sys/syscall.h>
 
 typedef int (*HookProc)(int code, int wParam, int lParam);
@@ -96,18 +97,22 @@ int DestroyIcon(intptr_t icon) {
     int (*dispose)(void *) = gdip("GdipDisposeImage");
     return icon && dispose && dispose((void *)icon) == 0;
 }
-/* An off-screen graphics: what is drawn on it is not shown. */
+/* An off-screen graphics: what is drawn on it is not shown. The add-in keeps the DC in a 32-bit
+ * Integer, so the handle is a copy of the graphics object in the low 2 GB, which libgdiplus reads
+ * (its type and image) to make a Graphics for the same bitmap. One DC serves every window. */
 int GetWindowDC(int hwnd) {
-    int (*context)(void *, void **) = gdip("GdipGetImageGraphicsContext");
-    void *g = 0, *bmp = blank_bitmap(1, 1);
-    if (bmp && context) context(bmp, &g);
-    return (int)(intptr_t)g;
+    static void *low;
+    if (!low) {
+        int (*context)(void *, void **) = gdip("GdipGetImageGraphicsContext");
+        void *g = 0, *bmp = blank_bitmap(1, 1);
+        if (!bmp || !context || context(bmp, &g) != 0) return 0;
+        low = mmap(0, 4096, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+        if (low == MAP_FAILED) { low = 0; return 0; }
+        memcpy(low, g, 1024);
+    }
+    return (int)(intptr_t)low;
 }
-int ReleaseDC(int hwnd, int hdc) {
-    int (*del)(void *) = gdip("GdipDeleteGraphics");
-    if (hdc && del) del((void *)(intptr_t)hdc);
-    return 1;
-}
+int ReleaseDC(int hwnd, int hdc) { return 1; }
 
 /* ---- windows: plain answers ---- */
 int SetForegroundWindow(intptr_t hwnd) { return 1; }
