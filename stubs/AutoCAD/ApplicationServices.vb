@@ -127,6 +127,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         Private Function Start(doc As Document) As Document
             Docs.Add(doc)
+            Host.ParentDocWindow(doc, True)
             RaiseEvent DocumentCreated(Me, New DocumentCollectionEventArgs(doc))
             MdiActiveDocument = doc
             Return doc
@@ -138,6 +139,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             MdiActiveDocument = doc
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(doc))
             Docs.Remove(doc)
+            Host.ParentDocWindow(doc, False)
             Active = Nothing
             RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(doc.Name))
             If Docs.Count > 0 Then MdiActiveDocument = Docs(Docs.Count - 1) Else Host.RefreshDrawing()

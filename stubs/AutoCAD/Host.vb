@@ -59,6 +59,15 @@ Namespace Autodesk.AutoCAD
         Private Function ClipboardListeners(<Out> hwnds As IntPtr(), max As Integer) As Integer
         End Function
 
+        <DllImport("user32.dll")>
+        Private Function SetParent(child As IntPtr, parent As IntPtr) As IntPtr
+        End Function
+
+        ''' <summary>An open drawing's window is a child of the drawing area, as AutoCAD's MDI children are; a closed one has no parent.</summary>
+        Friend Sub ParentDocWindow(doc As Document, open As Boolean)
+            SetParent(doc.Window.Handle, If(open, Window.Drawing.Handle, IntPtr.Zero))
+        End Sub
+
         <STAThread>
         Public Sub Main(args As String())
             Start(args)

@@ -131,10 +131,15 @@ int GetWindowRect(intptr_t hwnd, RECT *r) { memset(r, 0, sizeof *r); return 1; }
 int ClientToScreen(intptr_t hwnd, POINT *p) { return 1; }
 intptr_t SendMessage(intptr_t hwnd, int msg, intptr_t w, intptr_t l) { return 0; }
 int SetWindowPos(intptr_t hwnd, int after, int x, int y, int cx, int cy, int flags) { return 1; }
+/* Parents are kept for GetParent; a window given no parent is dropped. */
 intptr_t SetParent(intptr_t child, intptr_t parent) {
-    intptr_t old = 0;
-    for (int i = 0; i < MAX_SLOTS; i++)
-        if (parents[i][0] == child || !parents[i][0]) { old = parents[i][1]; parents[i][0] = child; parents[i][1] = parent; break; }
+    int i = 0;
+    while (i < MAX_SLOTS && parents[i][0] != child) i++;
+    if (i == MAX_SLOTS) for (i = 0; i < MAX_SLOTS && parents[i][0]; i++);
+    if (i == MAX_SLOTS) return 0;
+    intptr_t old = parents[i][0] == child ? parents[i][1] : 0;
+    parents[i][0] = parent ? child : 0;
+    parents[i][1] = parent;
     return old;
 }
 intptr_t GetParent(intptr_t hwnd) {
