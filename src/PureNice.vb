@@ -4,17 +4,14 @@
 Public Class PureNice
     Inherits Form
 
-    Private Declare Function FindWindowEx Lib "user32.dll" Alias "FindWindowExA" (ByVal hwndParent As IntPtr, ByVal hwndChildAfter As IntPtr, ByVal lpszClass As String, ByVal lpszWindow As String) As IntPtr
-
     Public Sub New()
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.ShowInTaskbar = False
         Me.StartPosition = FormStartPosition.Manual
         ' AddPureN按此高度在绘图区上方留出标签条
         Me.Size = New Size(My.Computer.Screen.WorkingArea.Width, 24)
-        ' AddPureN之前须有绘图区（MDIClient）的句柄
-        PureSpace.Common.AcadHwnd = Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle
-        PureSpace.Common.acClientHwnd = FindWindowEx(PureSpace.Common.AcadHwnd, IntPtr.Zero, "MDIClient", Nothing)
+        ' AddPureN之前须有绘图区的句柄：当前图纸窗口的父窗口
+        PureSpace.Common.acClientHwnd = PureSpace.Common.GetParent(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Window.Handle)
     End Sub
 
 End Class
