@@ -33,6 +33,10 @@ Namespace Autodesk.AutoCAD.Windows
             Form.FormBorderStyle = FormBorderStyle.SizableToolWindow
             Form.ShowInTaskbar = False
             Form.StartPosition = FormStartPosition.Manual
+            ' As in AutoCAD, the close box hides the palette; it can be shown again.
+            AddHandler Form.FormClosing, Sub(s, e)
+                                             If e.CloseReason = CloseReason.UserClosing Then e.Cancel = True : Form.Hide()
+                                         End Sub
             Host.Palettes.Add(Me)
         End Sub
 
