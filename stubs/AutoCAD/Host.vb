@@ -164,7 +164,7 @@ Namespace Autodesk.AutoCAD
                                 End Sub
             Commands("COPYCLIP") = Sub(d, a) Clip.Copy(d)
             Commands("PASTECLIP") = Sub(d, a) Clip.Paste(d)
-            Commands("SCRIPT") = Sub(d, a) Run(d, IO.File.ReadAllText(Arg(a)))
+            Commands("SCRIPT") = Sub(d, a) Run(d, String.Join(vbLf, IO.File.ReadAllLines(Arg(a)).Where(Function(l) Not l.StartsWith(";"))))
             Commands("NETLOAD") = Sub(d, a) NetLoad(Arg(a))
         End Sub
 
