@@ -198,6 +198,8 @@ Namespace Autodesk.AutoCAD
                 If doc IsNot Nothing AndAlso Application.DocumentManager.Contains(doc) Then doc.RaiseCommand(name, True)
                 doc = Application.DocumentManager.MdiActiveDocument
             End While
+            ' The drawing area shows what the commands drew.
+            RefreshDrawing()
         End Sub
 
         ''' <summary>Text sent to a drawing runs when the host is idle, in that drawing.</summary>
