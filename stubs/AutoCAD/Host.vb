@@ -173,7 +173,7 @@ Namespace Autodesk.AutoCAD
                                 End Sub
             Commands("COPYCLIP") = Sub(d, a) Clip.Copy(d)
             Commands("PASTECLIP") = Sub(d, a) Clip.Paste(d)
-            Commands("SCRIPT") = Sub(d, a) Run(d, IO.File.ReadAllText(Arg(a)))
+            Commands("SCRIPT") = Sub(d, a) Run(d, String.Join(vbLf, IO.File.ReadAllLines(Arg(a)).Where(Function(l) Not l.StartsWith(";"))))
             Commands("NETLOAD") = Sub(d, a) NetLoad(Arg(a))
         End Sub
 
@@ -207,6 +207,8 @@ Namespace Autodesk.AutoCAD
                 If doc IsNot Nothing AndAlso Application.DocumentManager.Contains(doc) Then doc.RaiseCommand(name, True)
                 doc = Application.DocumentManager.MdiActiveDocument
             End While
+            ' The drawing area shows what the commands drew.
+            RefreshDrawing()
         End Sub
 
         ''' <summary>Text sent to a drawing runs when the host is idle, in that drawing.</summary>
