@@ -265,7 +265,7 @@ CrePro:
     End Sub
 
 
-    Private Sub LoadExtraButton()
+    Friend Sub LoadExtraButton()
         Dim DLLINFO() As String
         Dim LLOC As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\ExtraB", True)
         ' On first run the ExtraB key is created and the strip stays hidden.

@@ -216,32 +216,10 @@ Public Class ExtraEditerForm
     End Sub
 
     ''' <summary>
-    ''' 按LoadExtraButton的做法由ExtraB重建额外命令栏，栏中按钮即为所存的命令。
+    ''' 由面板的LoadExtraButton按所存内容重建额外命令栏。
     ''' </summary>
     Private Sub ExtraEditerForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        Dim Bar As ToolStrip = Com.TP.ExtraCMD
-        Bar.Items.Clear()
-        Dim Reg As RegistryKey = ExtraKey()
-        For Each N As String In Reg.GetValueNames
-            Dim F() As String = CStr(Reg.GetValue(N)).Split("|")
-            If F.Length = 5 Then
-                Try
-                    Dim ExtB As New Com.ExtraButtonInfo(F(0), CShort(F(1)), F(2), F(3), F(4))
-                    Dim TT As New ToolStripButton
-                    TT.DisplayStyle = ToolStripItemDisplayStyle.Image
-                    TT.Image = My.Resources.Default_Button
-                    TT.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    TT.Margin = New Padding(0)
-                    TT.ToolTipText = F(4)
-                    Try : TT.Image = System.Drawing.Image.FromFile(F(3)) : Catch ex As Exception : End Try
-                    TT.Tag = ExtB
-                    AddHandler TT.Click, AddressOf DocumentsTabPanel.ExtraButton_Click
-                    Bar.Items.Add(TT)
-                Catch ex As Exception
-                End Try
-            End If
-        Next
-        Reg.Close()
-        Bar.Visible = Bar.Items.Count > 0
+        Com.TP.ExtraCMD.Items.Clear()
+        Com.TP.LoadExtraButton()
     End Sub
 End Class
