@@ -137,21 +137,10 @@ Public Class ExtraEditerForm
     End Sub
 
     ''' <summary>
-    ''' 由输入框拼出一条值；字段里有"|"或未选类型时返回Nothing。
+    ''' 由输入框拼出一条值。
     ''' </summary>
     Private Function EntryText() As String
-        If CKind.SelectedIndex < 0 Then
-            MsgBox("请选择命令类型。", MsgBoxStyle.Information, "额外命令编辑器")
-            Return Nothing
-        End If
-        Dim F() As String = New String() {CName.Text, CStr(CKind.SelectedIndex), CArgs.Text, CIcon.Text, CTips.Text}
-        For Each S As String In F
-            If S.Contains("|") Then
-                MsgBox("名称、参数、图标和提示中不能含有字符""|""。", MsgBoxStyle.Information, "额外命令编辑器")
-                Return Nothing
-            End If
-        Next
-        Return String.Join("|", F)
+        Return String.Join("|", New String() {CName.Text, CStr(CKind.SelectedIndex), CArgs.Text, CIcon.Text, CTips.Text})
     End Function
 
     Private Sub SelectValue(ByVal N As String)
@@ -162,7 +151,6 @@ Public Class ExtraEditerForm
 
     Private Sub AddB_Click(sender As Object, e As EventArgs) Handles AddB.Click
         Dim V As String = EntryText()
-        If V Is Nothing Then Exit Sub
         Dim Reg As RegistryKey = ExtraKey()
         Dim Names As New List(Of String)(Reg.GetValueNames)
         ' 新值名为"Extra"加三位序号，取第一个未用的，如"Extra003"。
@@ -180,7 +168,6 @@ Public Class ExtraEditerForm
     Private Sub ChangeB_Click(sender As Object, e As EventArgs) Handles ChangeB.Click
         If CmdList.SelectedItems.Count = 0 Then Exit Sub
         Dim V As String = EntryText()
-        If V Is Nothing Then Exit Sub
         Dim N As String = CmdList.SelectedItems(0).Tag
         Dim Reg As RegistryKey = ExtraKey()
         Reg.SetValue(N, V)
