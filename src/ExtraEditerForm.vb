@@ -56,7 +56,7 @@ Public Class ExtraEditerForm
         KeyTip.Text = "按键可用[Ctrl][Alt][Shift][Enter]"
         KeyTip.ForeColor = Color.Gray
         KeyTip.AutoSize = True
-        KeyTip.Location = New Point(378, 204)
+        KeyTip.Location = New Point(12, 339)
         Me.Controls.Add(KeyTip)
 
         AddLabel("参数", 234)
