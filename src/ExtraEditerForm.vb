@@ -56,7 +56,7 @@ Public Class ExtraEditerForm
         KeyTip.Text = "按键可用[Ctrl][Alt][Shift][Enter]"
         KeyTip.ForeColor = Color.Gray
         KeyTip.AutoSize = True
-        KeyTip.Location = New Point(378, 204)
+        KeyTip.Location = New Point(12, 339)
         Me.Controls.Add(KeyTip)
 
         AddLabel("参数", 234)
@@ -137,21 +137,10 @@ Public Class ExtraEditerForm
     End Sub
 
     ''' <summary>
-    ''' 由输入框拼出一条值；字段里有"|"或未选类型时返回Nothing。
+    ''' 由输入框拼出一条值。
     ''' </summary>
     Private Function EntryText() As String
-        If CKind.SelectedIndex < 0 Then
-            MsgBox("请选择命令类型。", MsgBoxStyle.Information, "额外命令编辑器")
-            Return Nothing
-        End If
-        Dim F() As String = New String() {CName.Text, CStr(CKind.SelectedIndex), CArgs.Text, CIcon.Text, CTips.Text}
-        For Each S As String In F
-            If S.Contains("|") Then
-                MsgBox("名称、参数、图标和提示中不能含有字符""|""。", MsgBoxStyle.Information, "额外命令编辑器")
-                Return Nothing
-            End If
-        Next
-        Return String.Join("|", F)
+        Return String.Join("|", New String() {CName.Text, CStr(CKind.SelectedIndex), CArgs.Text, CIcon.Text, CTips.Text})
     End Function
 
     Private Sub SelectValue(ByVal N As String)
@@ -162,7 +151,6 @@ Public Class ExtraEditerForm
 
     Private Sub AddB_Click(sender As Object, e As EventArgs) Handles AddB.Click
         Dim V As String = EntryText()
-        If V Is Nothing Then Exit Sub
         Dim Reg As RegistryKey = ExtraKey()
         Dim Names As New List(Of String)(Reg.GetValueNames)
         ' 新值名为"Extra"加三位序号，取第一个未用的，如"Extra003"。
@@ -180,7 +168,6 @@ Public Class ExtraEditerForm
     Private Sub ChangeB_Click(sender As Object, e As EventArgs) Handles ChangeB.Click
         If CmdList.SelectedItems.Count = 0 Then Exit Sub
         Dim V As String = EntryText()
-        If V Is Nothing Then Exit Sub
         Dim N As String = CmdList.SelectedItems(0).Tag
         Dim Reg As RegistryKey = ExtraKey()
         Reg.SetValue(N, V)
@@ -216,32 +203,10 @@ Public Class ExtraEditerForm
     End Sub
 
     ''' <summary>
-    ''' 按LoadExtraButton的做法由ExtraB重建额外命令栏，栏中按钮即为所存的命令。
+    ''' 由面板的LoadExtraButton按所存内容重建额外命令栏。
     ''' </summary>
     Private Sub ExtraEditerForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        Dim Bar As ToolStrip = Com.TP.ExtraCMD
-        Bar.Items.Clear()
-        Dim Reg As RegistryKey = ExtraKey()
-        For Each N As String In Reg.GetValueNames
-            Dim F() As String = CStr(Reg.GetValue(N)).Split("|")
-            If F.Length = 5 Then
-                Try
-                    Dim ExtB As New Com.ExtraButtonInfo(F(0), CShort(F(1)), F(2), F(3), F(4))
-                    Dim TT As New ToolStripButton
-                    TT.DisplayStyle = ToolStripItemDisplayStyle.Image
-                    TT.Image = My.Resources.Default_Button
-                    TT.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    TT.Margin = New Padding(0)
-                    TT.ToolTipText = F(4)
-                    Try : TT.Image = System.Drawing.Image.FromFile(F(3)) : Catch ex As Exception : End Try
-                    TT.Tag = ExtB
-                    AddHandler TT.Click, AddressOf DocumentsTabPanel.ExtraButton_Click
-                    Bar.Items.Add(TT)
-                Catch ex As Exception
-                End Try
-            End If
-        Next
-        Reg.Close()
-        Bar.Visible = Bar.Items.Count > 0
+        Com.TP.ExtraCMD.Items.Clear()
+        Com.TP.LoadExtraButton()
     End Sub
 End Class
