@@ -13,6 +13,7 @@ Public Class AboutTab
     Friend WithEvents ColorApply As CeButton
     Friend ThemeName As CeTextbox
     Friend ThemeColor As CeTextbox
+    Friend BackClr As CeTextbox
 
     Public Sub New()
         Me.Font = New System.Drawing.Font("微软雅黑", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
@@ -75,6 +76,15 @@ Public Class AboutTab
         ThemeColor.Width = 180
         ThemeColor.Text = Com.C_R & "," & Com.C_G & "," & Com.C_B & "," & Com.C_W
         P2.Controls.Add(ThemeColor)
+        P2.SetFlowBreak(ThemeColor, True)
+        Dim L3 As New Label
+        L3.Text = "背景色（R,G,B）"
+        L3.AutoSize = True
+        P2.Controls.Add(L3)
+        BackClr = New CeTextbox
+        BackClr.Width = 180
+        BackClr.Text = CStr(ReG.GetValue("BACKCLR", ""))
+        P2.Controls.Add(BackClr)
         ColorApply = NewButton("保存")
         P2.Controls.Add(ColorApply)
         ReG.Close()
@@ -172,7 +182,7 @@ Public Class AboutTab
                 Case "ONEHIDE"
                     .OneHide = B
                     ' Same rule as DocsPanels_ItemRemoved.
-                    If Not Com.IsBase Then Com.DTP.Visible = Not (B AndAlso .DocsPanels.Items.Count <= 1)
+                    If Not (Com.IsBase OrElse Com.Unistalled) Then Com.DTP.Visible = Not (B AndAlso .DocsPanels.Items.Count <= 1)
                 Case "HideMenu"
                     ' As the Ctrl+` hotkey does.
                     .HideMenu = B
@@ -237,6 +247,8 @@ Public Class AboutTab
             ThemeName.Text = "DEFAULT"
             MsgBox("无法加载主题" & Chr(34) & Na & Chr(34) & "，已恢复默认主题。", MsgBoxStyle.Information, "主题")
         End If
+        ' As DocumentsTabPanel_Load sets it after IniThemeICO; the renderer draws the rest from Com.
+        Com.TP.WorkGroup.Image = Com.WG(0)
         Com.TP.Refresh()
     End Sub
 
@@ -244,18 +256,36 @@ Public Class AboutTab
         ThemeClass.ResetTheme()
         SaveSet("THEMEICO", "DEFAULT")
         ThemeName.Text = "DEFAULT"
+        Com.TP.WorkGroup.Image = Com.WG(0)
         Com.TP.Refresh()
     End Sub
 
     Private Sub ColorApply_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ColorApply.Click
         Dim S() As String = ThemeColor.Text.Split(",")
-        If S.Length <> 4 OrElse Not (IsNumeric(S(0)) AndAlso IsNumeric(S(1)) AndAlso IsNumeric(S(2)) AndAlso IsNumeric(S(3))) Then
-            MsgBox("请输入以英文逗号分隔的四个数字。", MsgBoxStyle.Information, "主题色")
+        Dim B() As String = BackClr.Text.Split(",")
+        Dim TH(3) As Single, coor As Color
+        ' Converted as DocumentsTabPanel_Load converts THEME and BACKCLR, so what is kept loads again.
+        Try
+            For i As Integer = 0 To 3
+                TH(i) = CSng(S(i))
+            Next
+            coor = Color.FromArgb(CInt(B(0)), CInt(B(1)), CInt(B(2)))
+        Catch ex As Exception
+            MsgBox("主题色为四个、背景色为三个（0~255）以英文逗号分隔的数字。", MsgBoxStyle.Information, "颜色")
             Exit Sub
-        End If
-        Com.C_R = CSng(S(0)) : Com.C_G = CSng(S(1)) : Com.C_B = CSng(S(2)) : Com.C_W = CSng(S(3))
-        ' Same format as Ining.
+        End Try
+        Com.C_R = TH(0) : Com.C_G = TH(1) : Com.C_B = TH(2) : Com.C_W = TH(3)
+        ' Same formats as Ining.
         SaveSet("THEME", Com.C_R & "," & Com.C_G & "," & Com.C_B & "," & Com.C_W)
+        SaveSet("BACKCLR", coor.R & "," & coor.G & "," & coor.B)
+        ' Applied as DocumentsTabPanel_Load applies BACKCLR.
+        With Com.TP
+            .TableLayoutPanel1.BackColor = coor
+            .DocsPanels.BackColor = coor
+            .MenuBa.BackColor = coor
+            .ExtraCMD.BackColor = coor
+        End With
+        Com.BBclr = coor
     End Sub
 
     Private Sub CloseMe_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CloseMe.Click
