@@ -188,12 +188,13 @@ Partial Public Class DocumentsTabPanel  '边缘面板
         crashs = My.Computer.Registry.CurrentUser.OpenSubKey(HostApplicationServices.Current.RegistryProductRootKey _
                                                               + "\Applications\AutoCAD Duotab.dll\CrashDeal", True)
         Try
-            ' DeleteValue throws when the name was never recorded, and that case is ignored.
+            ' DeleteValue throws when the name was never recorded, or when crashs is Nothing because
+            ' an uninstall removed the add-in's key at quit; both cases are ignored.
             crashs.DeleteValue(s1)
+            crashs.Close()
         Catch ex As System.Exception
 
         End Try
-        crashs.Close()
 
     End Sub
 
