@@ -223,32 +223,32 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Uninstall_IsAskedFor_ThenCarriedOutAtQuit()
-        Only(Dwg("a.dwg"))
-        Dim loader = AppKey.GetValue("LOADER")
+    Public Sub Uninstall_IsAskedFor_ThenCarriedOutAtQuitWhileTheDrawingsClose()
+        Only(Dwg("a.dwg"), Dwg("b.dwg"), Dwg("u.dwg"))
         Try
             Session.Answer = MsgBoxResult.No
             Dialog(Of ProFileSet)(AddressOf ClickPane, Sub(f) f.UnInstall.PerformClick())
             Assert.False(Ui(Function() Com.Unistalled))
             Session.Answer = MsgBoxResult.Yes
-            Dialog(Of ProFileSet)(AddressOf ClickPane,
-                                  Sub(f)
-                                      f.HoldIni.Checked = True
-                                      f.UnInstall.PerformClick()
-                                  End Sub)
-            Assert.True(Ui(Function() Com.Unistalled AndAlso Com.HoldInis AndAlso Not Com.DTP.Visible))
+            Dialog(Of ProFileSet)(AddressOf ClickPane, Sub(f) f.UnInstall.PerformClick())
+            Assert.True(Ui(Function() Com.Unistalled AndAlso Not Com.HoldInis AndAlso Not Com.DTP.Visible))
             RaiseQuitWillStart()
-            Assert.Equal("", AppKey.GetValue("LOADER"))
-            Assert.NotNull(AppKey.GetValue("SHOWTHUM"))
+            Assert.Null(AppKey)
+            Ui(Sub() Application.DocumentManager.First(Function(d) d.Name = Dwg("u.dwg")).CloseAndDiscard())
+            Assert.Null(AppKey)
         Finally
+            ' Two drawings are open, so Initialize writes the key again and leaves the session's panel as it is.
             Session.Answer = MsgBoxResult.Yes
+            Only(Dwg("a.dwg"), Dwg("b.dwg"))
             Ui(Sub()
                    Com.Unistalled = False
-                   Com.HoldInis = False
                    Com.DTP.Visible = True
+                   Call New DuoTab().Initialize()
+                   Com.TP.Ining()
                End Sub)
-            AppKey(True).SetValue("LOADER", loader)
+            AppKey(True).CreateSubKey("CrashDeal")
             TakeMessages()
+            Only(Dwg("a.dwg"))
         End Try
     End Sub
 End Class
