@@ -73,6 +73,8 @@ Namespace Autodesk.AutoCAD
             Window = New MainForm
             Window.Show()
             System.Windows.Forms.Application.AddMessageFilter(New KeyFilter)
+            ' An add-in's unhandled exception is reported and AutoCAD goes on (Mono would end the program).
+            AddHandler System.Windows.Forms.Application.ThreadException, Sub(s, e) WriteLine(e.Exception.ToString)
             Dim dwgs As New List(Of String), loads As New List(Of String), script As String = Nothing
             For i = 0 To args.Length - 1
                 Select Case LCase(args(i))
