@@ -262,7 +262,7 @@ Partial Public Class DocumentsTabPanel
             ' A reorder happens only when the data is exactly one file and it equals the dragged
             ' tab's document name.
             If files.Length = 1 And files(0) = DragTbn.Tag.doc.name Then
-                If j <> i OrElse j <> i + 1 Then
+                If j <> i AndAlso j <> i + 1 Then
                     ' A new button is built rather than moving the item. It copies the Tag, state
                     ' and every handler of the dragged tab.
                     Dim T As New ToolstripButtonWithCloseButton
