@@ -427,6 +427,8 @@ Partial Public Class DocumentsTabPanel
             ExtraCMD.BackColor = coor
             Com.BBclr = coor
         End If
+        ' 收藏夹（FavGroup、PasteToTicks）只打开WorkGroupStick，由此创建
+        ReG.CreateSubKey("WorkGroupStick").Close()
         ReG.Close()
 
         ' 右侧留出14px的关闭按钮
