@@ -343,6 +343,11 @@ Public Class FileBang
         End Get
         Set(value As Integer)
             Index1 = value
+            ' The tile moves to its new slot in five Timer2 steps.
+            Tolocation = New Point(Left, value * (Height + 1))
+            DeltaY = (Tolocation.Y - Top) / 5
+            YY = 0
+            Timer2.Start()
         End Set
     End Property
 End Class
