@@ -262,7 +262,7 @@ Partial Public Class DocumentsTabPanel
             ' A reorder happens only when the data is exactly one file and it equals the dragged
             ' tab's document name.
             If files.Length = 1 And files(0) = DragTbn.Tag.doc.name Then
-                If j <> i OrElse j <> i + 1 Then
+                If j <> i AndAlso j <> i + 1 Then
                     ' A new button is built rather than moving the item. It copies the Tag, state
                     ' and every handler of the dragged tab.
                     Dim T As New ToolstripButtonWithCloseButton
@@ -427,6 +427,8 @@ Partial Public Class DocumentsTabPanel
             ExtraCMD.BackColor = coor
             Com.BBclr = coor
         End If
+        ' 收藏夹（FavGroup、PasteToTicks）只打开WorkGroupStick，由此创建
+        ReG.CreateSubKey("WorkGroupStick").Close()
         ReG.Close()
 
         ' 右侧留出14px的关闭按钮
