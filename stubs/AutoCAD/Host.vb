@@ -59,6 +59,10 @@ Namespace Autodesk.AutoCAD
         Private Function ClipboardListeners(<Out> hwnds As IntPtr(), max As Integer) As Integer
         End Function
 
+        <DllImport("user32.dll")>
+        Private Function ClipboardSets() As Integer
+        End Function
+
         <STAThread>
         Public Sub Main(args As String())
             Start(args)
@@ -73,6 +77,20 @@ Namespace Autodesk.AutoCAD
             Window = New MainForm
             Window.Show()
             System.Windows.Forms.Application.AddMessageFilter(New KeyFilter)
+            ' The clipboard's listeners hear of each set of the clipboard, as Windows tells them. Mono sets
+            ' the clipboard in several owner changes, so they are told once the changes have stopped coming.
+            Clip.CarryBitmaps()
+            ClipboardSets()
+            Dim watch As New Timer With {.Interval = 100}, heard = False
+            AddHandler watch.Tick, Sub()
+                                       If ClipboardSets() > 0 Then
+                                           heard = True
+                                       ElseIf heard Then
+                                           heard = False
+                                           ClipboardChanged()
+                                       End If
+                                   End Sub
+            watch.Start()
             Dim dwgs As New List(Of String), loads As New List(Of String), script As String = Nothing
             For i = 0 To args.Length - 1
                 Select Case LCase(args(i))
@@ -309,7 +327,17 @@ Namespace Autodesk.AutoCAD
             End Using
             data.SetData(DataFormats.Bitmap, pic)
             Clipboard.SetDataObject(data, True)
-            Host.ClipboardChanged()
+        End Sub
+
+        ''' <summary>Mono's X11 clipboard hands back nothing for the Bitmap format (X's BITMAP atom), so
+        ''' Clipboard.GetImage would find no picture. The format gets a named atom of its own, which Mono
+        ''' carries serialized like other data; a Bitmap set on its own is found by its type's name.</summary>
+        Public Sub CarryBitmaps()
+            Dim byType = DataFormats.GetFormat(GetType(Bitmap).FullName)
+            For Each f In {DataFormats.GetFormat(DataFormats.Bitmap), byType}
+                f.GetType.GetField("id", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, byType.Id)
+                f.GetType.GetField("is_serializable", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, True)
+            Next
         End Sub
 
         Public Sub Paste(doc As ApplicationServices.Document)

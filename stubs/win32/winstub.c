@@ -2,8 +2,9 @@
  * by Mono through the dllmap in "AutoCAD DuoTab.dll.config". Plain answers where Windows would
  * draw or move windows; real ones where a job depends on them: keyboard hooks are kept and called
  * by the host for each key (CallKeyboardHooks), clipboard listeners are kept and handed to the
- * host (ClipboardListeners), which sends them WM_CLIPBOARDUPDATE. Icons and window DCs are
- * blank GDI+ images of Mono's libgdiplus, so System.Drawing can use the handles. */
+ * host (ClipboardListeners), which sends them WM_CLIPBOARDUPDATE when XFixes tells of a set of the
+ * clipboard (ClipboardSets). Icons and window DCs are blank GDI+ images of Mono's libgdiplus, so
+ * System.Drawing can use the handles. */
 #include <dlfcn.h>
 #include <stdint.h>
 #include <string.h>
@@ -56,6 +57,36 @@ int RemoveClipboardFormatListener(intptr_t hwnd) {
 int ClipboardListeners(intptr_t *out, int max) {
     int n = 0;
     for (int i = 0; i < MAX_SLOTS && n < max; i++) if (listeners[i]) out[n++] = listeners[i];
+    return n;
+}
+/* Every set of the CLIPBOARD selection, by this process or another X client: XFixes tells a
+ * connection of its own. Answers how many sets came since the last call; the host polls it and
+ * then sends WM_CLIPBOARDUPDATE. */
+static void *xlib(const char *lib, const char *name) {
+    void *h = dlopen(lib, RTLD_NOW);
+    return h ? dlsym(h, name) : 0;
+}
+int ClipboardSets(void) {
+    static void *dpy;
+    static int base = -1;
+    long ev[24];
+    int n = 0;
+    int (*pending)(void *) = xlib("libX11.so.6", "XPending");
+    int (*next)(void *, long *) = xlib("libX11.so.6", "XNextEvent");
+    if (!dpy) {
+        void *(*open)(const char *) = xlib("libX11.so.6", "XOpenDisplay");
+        unsigned long (*atom)(void *, const char *, int) = xlib("libX11.so.6", "XInternAtom");
+        unsigned long (*root)(void *) = xlib("libX11.so.6", "XDefaultRootWindow");
+        int (*query)(void *, int *, int *) = xlib("libXfixes.so.3", "XFixesQueryExtension");
+        int (*version)(void *, int *, int *) = xlib("libXfixes.so.3", "XFixesQueryVersion");
+        void (*select)(void *, unsigned long, unsigned long, unsigned long) = xlib("libXfixes.so.3", "XFixesSelectSelectionInput");
+        int err, major = 5, minor = 0;
+        if (!open || !query || !(dpy = open(0))) return 0;
+        if (!query(dpy, &base, &err)) return 0;
+        version(dpy, &major, &minor);
+        select(dpy, root(dpy), atom(dpy, "CLIPBOARD", 0), 1 /* XFixesSetSelectionOwnerNotifyMask */);
+    }
+    while (pending(dpy)) { next(dpy, ev); if ((int)ev[0] == base) n++; }
     return n;
 }
 /* The viewer chain has no other viewer here. */
