@@ -132,14 +132,15 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return doc
         End Function
 
-        ''' <summary>A drawing closes as the active one: DocumentDestroyed comes before the next is activated.</summary>
+        ''' <summary>A drawing closes as the active one: DocumentDestroyed comes before the next is activated,
+        ''' while the drawing is still counted (Count is 1 there when the last one closes).</summary>
         Friend Sub Close(doc As Document)
             If Not Docs.Contains(doc) Then Exit Sub
             MdiActiveDocument = doc
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(doc))
-            Docs.Remove(doc)
             Active = Nothing
             RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(doc.Name))
+            Docs.Remove(doc)
             If Docs.Count > 0 Then MdiActiveDocument = Docs(Docs.Count - 1) Else Host.RefreshDrawing()
         End Sub
 

@@ -33,6 +33,12 @@ Namespace Autodesk.AutoCAD.Windows
             Form.FormBorderStyle = FormBorderStyle.SizableToolWindow
             Form.ShowInTaskbar = False
             Form.StartPosition = FormStartPosition.Manual
+            ' The close box hides the palette, as AutoCAD's does.
+            AddHandler Form.FormClosing, Sub(s, e)
+                                             If e.CloseReason <> CloseReason.UserClosing Then Exit Sub
+                                             e.Cancel = True
+                                             Form.Hide()
+                                         End Sub
             Host.Palettes.Add(Me)
         End Sub
 
