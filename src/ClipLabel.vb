@@ -85,10 +85,6 @@ Public Class ClipLabel
 
     End Sub
 
-    Private Sub ClipLabel_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
-        Dispose(True)
-    End Sub
-
     Private Sub ClipLabel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         MS = MouseState.MouseDown
         If InClearAct Then
