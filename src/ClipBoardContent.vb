@@ -84,9 +84,7 @@ Public Class ClipBoardContent
         ' first.
         Dim regkey As RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD DuoTab.dll\ClipBoard")
         CommonUse.DbMode = regkey.GetValue("DBMODE", 1)
-        ' Registry value names are case-insensitive, so this reads the same value that
-        ' MoreClip_Click writes as "AllClip".
-        CommonUse.AllClip = regkey.GetValue("Allclip", 0)
+        CommonUse.AllClip = regkey.GetValue("AllClip", 0)
         CommonUse.SelSty = regkey.GetValue("SelSty", 0)
         ' A stored height overrides the default computed from the table height.
         CommonUse.ClipBoardHeight = regkey.GetValue("ClipBoardHeight", CommonUse.ClipBoardHeight)
@@ -152,7 +150,7 @@ Public Class ClipBoardContent
                                 Dim oldclip As ClipLabel = FlowLayoutPanel1.Controls.Item(0)
                                 If oldclip.ClipS = ClipStyle.Image AndAlso MatchImage(SnapShot, oldclip.Image0) = False Then
                                     AddClip(Nothing, "图像", SnapShot, ClipStyle.Image)
-                                ElseIf oldclip.ClipS <> ClipStyle.Text Then
+                                ElseIf oldclip.ClipS <> ClipStyle.Image Then
                                     AddClip(Nothing, "图像", SnapShot, ClipStyle.Image)
                                 End If
                             Else
@@ -212,7 +210,7 @@ Public Class ClipBoardContent
                                 Dim oldclip As ClipLabel = FlowLayoutPanel1.Controls.Item(0)
                                 If oldclip.ClipS = ClipStyle.Image AndAlso MatchImage(SnapShot, oldclip.Image0) = False Then
                                     AddClip(Nothing, "图像", SnapShot, ClipStyle.Image)
-                                ElseIf oldclip.ClipS <> ClipStyle.Text Then
+                                ElseIf oldclip.ClipS <> ClipStyle.Image Then
                                     AddClip(Nothing, "图像", SnapShot, ClipStyle.Image)
                                 End If
                             Else
