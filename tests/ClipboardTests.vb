@@ -6,6 +6,12 @@ Imports AutoCAD_DuoTab
 ''' <summary>Job 15: the clipboard palette (CLIPBOARD, the main menu's 剪贴板) and its saved selection sets.</summary>
 <Collection("AutoCAD")>
 Public Class ClipboardTests
+    Implements IDisposable
+
+    ''' <summary>The palette is hidden again after each test, as the session had it.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ui(Sub() CommonUse.ClipBoardPanel.Visible = False)
+    End Sub
 
     ''' <summary>The palette as the main menu's item opens it (it sends "clipboard "), its lists emptied.</summary>
     Private Function Palette() As ClipBoardContent

@@ -272,13 +272,19 @@ Namespace Autodesk.AutoCAD
 
         ''' <summary>Sends WM_CLIPBOARDUPDATE to each window registered with AddClipboardFormatListener.</summary>
         Public Sub ClipboardChanged()
+            ' Mono answers Nothing for an empty clipboard, where Windows gives an empty data object.
+            If Clipboard.GetDataObject Is Nothing Then Exit Sub
             Dim hwnds(63) As IntPtr
             Dim n = ClipboardListeners(hwnds, hwnds.Length)
             For i = 0 To n - 1
                 Dim c = Control.FromHandle(hwnds(i))
                 If c Is Nothing Then Continue For
                 Dim m = Message.Create(hwnds(i), &H31D, IntPtr.Zero, IntPtr.Zero)
-                GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {m})
+                Try
+                    GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {m})
+                Catch ex As TargetInvocationException
+                    WriteLine(ex.InnerException.ToString)
+                End Try
             Next
         End Sub
 
