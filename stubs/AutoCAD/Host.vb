@@ -51,11 +51,13 @@ Namespace Autodesk.AutoCAD
         Private ReadOnly Loaded As New List(Of Assembly)
         Private Quitting As Boolean
 
-        <DllImport("user32.dll")>
+        ' The Windows stand-in's own entry points, named by its file: the build writes acad.exe.config
+        ' without the dllmap, and a second AutoCAD started by path would not find that file anyway.
+        <DllImport("libwinstub.so")>
         Private Function CallKeyboardHooks(vk As Integer, flags As Integer) As Integer
         End Function
 
-        <DllImport("user32.dll")>
+        <DllImport("libwinstub.so")>
         Private Function ClipboardListeners(<Out> hwnds As IntPtr(), max As Integer) As Integer
         End Function
 
