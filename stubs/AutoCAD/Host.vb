@@ -88,6 +88,9 @@ Namespace Autodesk.AutoCAD
             root.CreateSubKey("Profiles\<<未命名配置>>").Close()
             If root.OpenSubKey("Profiles").GetValue("") Is Nothing Then root.CreateSubKey("Profiles").SetValue("", "<<未命名配置>>")
             root.Close()
+            ' Where AutoCAD is installed, as its setup records it for the machine. The closing "/" keeps
+            ' a "\acad.exe" joined to it inside this folder, so a program started so finds its own files.
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(HostApplicationServices.Current.RegistryProductRootKey).SetValue("AcadLocation", IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & "/")
             ' The drawing file types, as AutoCAD's setup registers them.
             For Each ext In {".dwg", ".dwt", ".dws", ".dxf"}
                 Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(ext).SetValue("", "AutoCAD" & ext)
