@@ -27,14 +27,17 @@ Namespace Autodesk.AutoCAD
             Controls.Add(Input)
             Controls.Add(Status)
             Status.Items.Add(Progress)
-            AddHandler Input.KeyDown, Sub(s, e)
-                                          If e.KeyCode = Keys.Enter Then
-                                              Dim text = Input.Text
-                                              Input.Clear()
-                                              e.SuppressKeyPress = True
-                                              Host.Run(Application.DocumentManager.MdiActiveDocument, text)
-                                          End If
-                                      End Sub
+            ' Enter's character runs the line: keys sent to the window (SendKeys) have their characters
+            ' queued after all the key presses, so at Enter's key press the line is not yet typed.
+            AddHandler Input.KeyPress, Sub(s, e)
+                                           If e.KeyChar = vbCr Then
+                                               Dim text = Input.Text
+                                               Input.Clear()
+                                               e.Handled = True
+                                               Host.Run(Application.DocumentManager.MdiActiveDocument, text)
+                                           End If
+                                       End Sub
+            ActiveControl = Input
             AddHandler Drawing.SelectedIndexChanged, Sub()
                                                          Dim doc = Application.DocumentManager.MdiActiveDocument
                                                          If Filling OrElse doc Is Nothing Then Exit Sub
@@ -61,6 +64,33 @@ Namespace Autodesk.AutoCAD
         Private Function ClipboardListeners(<Out> hwnds As IntPtr(), max As Integer) As Integer
         End Function
 
+        <DllImport("libX11.so.6")>
+        Private Function XOpenDisplay(name As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XInternAtom(display As IntPtr, name As String, onlyIfExists As Boolean) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XDefaultRootWindow(display As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XChangeProperty(display As IntPtr, w As IntPtr, prop As IntPtr, type As IntPtr, format As Integer, mode As Integer, data As IntPtr(), n As Integer) As Integer
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XCloseDisplay(display As IntPtr) As Integer
+        End Function
+
+        ''' <summary>
+        ''' Makes the main window the active one, as AutoCAD's frame is in the foreground on Windows. No
+        ''' window manager runs under Xvfb to do it, and keys sent to the active window (SendKeys) go
+        ''' nowhere without one.
+        ''' </summary>
+        Public Sub Activate()
+            Dim d = XOpenDisplay(IntPtr.Zero)
+            XChangeProperty(d, XDefaultRootWindow(d), XInternAtom(d, "_NET_ACTIVE_WINDOW", False), New IntPtr(33), 32, 0, {Window.Handle}, 1)
+            XCloseDisplay(d)
+        End Sub
+
         <STAThread>
         Public Sub Main(args As String())
             Start(args)
@@ -74,6 +104,7 @@ Namespace Autodesk.AutoCAD
         Public Sub Start(args As String())
             Window = New MainForm
             Window.Show()
+            Activate()
             System.Windows.Forms.Application.AddMessageFilter(New KeyFilter)
             Dim dwgs As New List(Of String), loads As New List(Of String), script As String = Nothing
             For i = 0 To args.Length - 1
