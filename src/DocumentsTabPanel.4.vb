@@ -398,8 +398,6 @@ Partial Public Class DocumentsTabPanel
             Try
                 Dim tbnd As ToolstripButtonWithCloseButton = tbno
                 adot = tbnd.Tag.doc
-                ' The "*" is removed from the tab text before the save is attempted.
-                tbnd.HText = tbnd.Text.Replace("*", "")
                 If adot.Name.Contains(":") Then
 
                     If SaveBak Then
@@ -415,6 +413,8 @@ Partial Public Class DocumentsTabPanel
                 Else
                     adot.SendStringToExecute("save ", True, False, False)
                 End If
+                ' The tab text is refreshed after the save, so the "*" goes with it.
+                tbnd.HText = tbnd.Text.Replace("*", "")
             Catch ex As Exception
 
             End Try
