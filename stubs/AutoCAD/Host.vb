@@ -27,14 +27,17 @@ Namespace Autodesk.AutoCAD
             Controls.Add(Input)
             Controls.Add(Status)
             Status.Items.Add(Progress)
-            AddHandler Input.KeyDown, Sub(s, e)
-                                          If e.KeyCode = Keys.Enter Then
-                                              Dim text = Input.Text
-                                              Input.Clear()
-                                              e.SuppressKeyPress = True
-                                              Host.Run(Application.DocumentManager.MdiActiveDocument, text)
-                                          End If
-                                      End Sub
+            ' Enter's character runs the line: keys sent to the window (SendKeys) have their characters
+            ' queued after all the key presses, so at Enter's key press the line is not yet typed.
+            AddHandler Input.KeyPress, Sub(s, e)
+                                           If e.KeyChar = vbCr Then
+                                               Dim text = Input.Text
+                                               Input.Clear()
+                                               e.Handled = True
+                                               Host.Run(Application.DocumentManager.MdiActiveDocument, text)
+                                           End If
+                                       End Sub
+            ActiveControl = Input
             AddHandler Drawing.SelectedIndexChanged, Sub()
                                                          Dim doc = Application.DocumentManager.MdiActiveDocument
                                                          If Filling OrElse doc Is Nothing Then Exit Sub
@@ -51,15 +54,16 @@ Namespace Autodesk.AutoCAD
         Private ReadOnly Loaded As New List(Of Assembly)
         Private Quitting As Boolean
 
-        <DllImport("user32.dll")>
+        ' The Windows stand-in's entry points that the host itself calls, named by the stand-in's file.
+        <DllImport("libwinstub.so")>
         Private Function CallKeyboardHooks(vk As Integer, flags As Integer) As Integer
         End Function
 
-        <DllImport("user32.dll")>
+        <DllImport("libwinstub.so")>
         Private Function ClipboardListeners(<Out> hwnds As IntPtr(), max As Integer) As Integer
         End Function
 
-        <DllImport("user32.dll")>
+        <DllImport("libwinstub.so")>
         Private Function SetParent(child As IntPtr, parent As IntPtr) As IntPtr
         End Function
 
@@ -68,9 +72,36 @@ Namespace Autodesk.AutoCAD
             SetParent(doc.Window.Handle, If(open, Window.Drawing.Handle, IntPtr.Zero))
         End Sub
 
-        <DllImport("user32.dll")>
+        <DllImport("libwinstub.so")>
         Private Function ClipboardSets() As Integer
         End Function
+
+        <DllImport("libX11.so.6")>
+        Private Function XOpenDisplay(name As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XInternAtom(display As IntPtr, name As String, onlyIfExists As Boolean) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XDefaultRootWindow(display As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XChangeProperty(display As IntPtr, w As IntPtr, prop As IntPtr, type As IntPtr, format As Integer, mode As Integer, data As IntPtr(), n As Integer) As Integer
+        End Function
+        <DllImport("libX11.so.6")>
+        Private Function XCloseDisplay(display As IntPtr) As Integer
+        End Function
+
+        ''' <summary>
+        ''' Makes the main window the active one, as AutoCAD's frame is in the foreground on Windows. No
+        ''' window manager runs under Xvfb to do it, and keys sent to the active window (SendKeys) go
+        ''' nowhere without one.
+        ''' </summary>
+        Public Sub Activate()
+            Dim d = XOpenDisplay(IntPtr.Zero)
+            XChangeProperty(d, XDefaultRootWindow(d), XInternAtom(d, "_NET_ACTIVE_WINDOW", False), New IntPtr(33), 32, 0, {Window.Handle}, 1)
+            XCloseDisplay(d)
+        End Sub
 
         <STAThread>
         Public Sub Main(args As String())
@@ -85,6 +116,7 @@ Namespace Autodesk.AutoCAD
         Public Sub Start(args As String())
             Window = New MainForm
             Window.Show()
+            Activate()
             System.Windows.Forms.Application.AddMessageFilter(New KeyFilter)
             ' An add-in's unhandled exception is reported and AutoCAD goes on (Mono would end the program).
             AddHandler System.Windows.Forms.Application.ThreadException, Sub(s, e) WriteLine(e.Exception.ToString)
@@ -115,6 +147,9 @@ Namespace Autodesk.AutoCAD
             root.CreateSubKey("Profiles\<<未命名配置>>").Close()
             If root.OpenSubKey("Profiles").GetValue("") Is Nothing Then root.CreateSubKey("Profiles").SetValue("", "<<未命名配置>>")
             root.Close()
+            ' Where AutoCAD is installed, as its setup records it for the machine. The closing "/" keeps
+            ' a "\acad.exe" joined to it inside this folder, so a program started so finds its own files.
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(HostApplicationServices.Current.RegistryProductRootKey).SetValue("AcadLocation", IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & "/")
             ' The drawing file types, as AutoCAD's setup registers them.
             For Each ext In {".dwg", ".dwt", ".dws", ".dxf"}
                 Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(ext).SetValue("", "AutoCAD" & ext)
