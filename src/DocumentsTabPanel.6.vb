@@ -117,7 +117,7 @@ Partial Public Class DocumentsTabPanel
             Dim docnameA$ = Pare.Tag.doc.name
             ' Favourites are values under WorkGroupStick, and each value holds one full drawing
             ' name.
-            Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick")
+            Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
             Dim TarBs$() = DocsReg.GetValueNames
             Dim WgsN% = TarBs.Length
             For rr As Short = 0 To WgsN% - 1
@@ -143,7 +143,7 @@ Partial Public Class DocumentsTabPanel
                 ' multi-select case.
                 If CStr(ddt.Tag.doc.name).Contains(":") Then
                     Dim docnameA$ = ddt.Tag.doc.name
-                    Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick")
+                    Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
                     Dim TarBs$() = DocsReg.GetValueNames
                     Dim WgsN% = TarBs.Length
                     For yy As Short = 0 To WgsN% - 1

@@ -86,6 +86,7 @@ Public Class MenuTests
             Assert.Equal({m1}, sticks.GetValueNames.Select(AddressOf sticks.GetValue))
         Finally
             AppKey(True).DeleteSubKeyTree("WorkGroupStick", False)
+            AppKey(True).CreateSubKey("WorkGroupStick")
         End Try
 
         Choose(m1, Function(p) p.CloseMeExit)
@@ -216,6 +217,7 @@ Public Class MenuTests
             Assert.Equal({s1, s3}, sticks.GetValueNames.Select(AddressOf sticks.GetValue).OrderBy(Function(s) s))
         Finally
             AppKey(True).DeleteSubKeyTree("WorkGroupStick", False)
+            AppKey(True).CreateSubKey("WorkGroupStick")
         End Try
         Pick(s1, s3)
         Choose(s1, Function(p) p.hideMe)

@@ -247,6 +247,7 @@ Public Class SettingsTests
                    Com.TP.Ining()
                End Sub)
             AppKey(True).CreateSubKey("CrashDeal")
+            AppKey(True).CreateSubKey("WorkGroupStick")
             TakeMessages()
             Only(Dwg("a.dwg"))
         End Try

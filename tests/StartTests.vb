@@ -189,6 +189,7 @@ Public Class StartTests
                    Com.TP.Ining()
                End Sub)
             AppKey(True).CreateSubKey("CrashDeal")
+            AppKey(True).CreateSubKey("WorkGroupStick")
             TakeMessages()
         End Try
     End Sub

@@ -114,6 +114,8 @@ Namespace Autodesk.AutoCAD
         ''' named by /ld, then opens the other drawings and runs the /b script.
         ''' </summary>
         Public Sub Start(args As String())
+            ' Mono's X input method crashes on some key events under Xvfb; keys are read without it.
+            Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
             Window = New MainForm
             Window.Show()
             Activate()
