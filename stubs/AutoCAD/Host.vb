@@ -115,7 +115,7 @@ Namespace Autodesk.AutoCAD
         ''' </summary>
         Public Sub Start(args As String())
             ' Mono's X input method crashes on some key events under Xvfb; keys are read without it.
-            Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
+            If Environment.GetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE") Is Nothing Then Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
             Window = New MainForm
             Window.Show()
             Activate()

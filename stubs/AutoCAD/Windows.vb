@@ -30,6 +30,8 @@ Namespace Autodesk.AutoCAD.Windows
 
         Public Sub New(name As String)
             Form.Text = name
+            ' A floating palette first shows at the right of the drawing area, clear of the docked one.
+            If Host.Window IsNot Nothing Then Form.Location = Host.Window.PointToScreen(New Point(Host.Window.ClientSize.Width - 320, 90))
             Form.FormBorderStyle = FormBorderStyle.SizableToolWindow
             Form.ShowInTaskbar = False
             Form.StartPosition = FormStartPosition.Manual
