@@ -432,6 +432,9 @@ Public Class ClipBoardContent
         Dim Data1() As Byte = MS.GetBuffer
         Dim Data2() As Byte = MS2.GetBuffer
         If Data1.Length <> Data2.Length Then Return False
+        For i = 0 To Data1.Length - 1
+            If Data1(i) <> Data2(i) Then bl = False : Exit For
+        Next
         Return bl
     End Function
 

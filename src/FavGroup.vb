@@ -84,6 +84,8 @@ Public Class FavGroup
     Private Sub FavGroup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim reg As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
         Dim keys As String() = reg.GetValueNames()
+        ' The names are numbered as saved (Stick000 first); sorted, the tiles keep that order.
+        Array.Sort(keys)
         ' At most twenty entries load, indices 0 to 19; an empty key loads none.
         For i = 0 To Math.Min(keys.Length - 1, 19)
             Dim FB As New FileBang(CStr(reg.GetValue(keys(i))), i)

@@ -122,11 +122,12 @@ Public Class ClipboardTests
         Assert.Empty(Items(p.FlowLayoutPanel1))
         Raise(p.MoreClip, "OnClick")
         Try
-            Dim pic As New Bitmap(40, 30)
-            For Each item In {"t1", "t1", pic, pic, "t1"}
+            Dim pic As New Bitmap(40, 30), other As New Bitmap(40, 30)
+            other.SetPixel(1, 1, Color.Red)
+            For Each item In {"t1", "t1", pic, pic, other, other, "t1"}
                 copy(item)
             Next
-            Assert.Equal({"t1", "图像", "t1"}, Items(p.FlowLayoutPanel1))
+            Assert.Equal({"t1", "图像", "图像", "t1"}, Items(p.FlowLayoutPanel1))
 
             Drain()
             Ui(Sub() CommonUse.ClipBoardPanel.Visible = False)

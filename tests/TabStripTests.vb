@@ -313,6 +313,7 @@ Public Class TabStripTests
         Ui(Sub() Com.TP.WorkGroup.PerformClick())
         Dim t = Tiles()
         Dim files = t.Select(Function(f) f.FileName).ToList
+        Assert.Equal(Enumerable.Range(0, 4).Select(Function(i) Dwg("f" & i & ".dwg")), files)
         Mouse(t(0), "OnMouseDown", Mb.Left, 50, 10)
         Mouse(t(0), "OnMouseMove", Mb.Left, 50, 65)
         Mouse(t(0), "OnMouseUp", Mb.Left, 50, 10)
