@@ -67,6 +67,22 @@ Namespace Autodesk.AutoCAD
         Private Function SetParent(child As IntPtr, parent As IntPtr) As IntPtr
         End Function
 
+        Private Delegate Function Reparenter(child As IntPtr, parent As IntPtr) As IntPtr
+        <DllImport("libwinstub.so")>
+        Private Sub SetParentHook(hook As Reparenter)
+        End Sub
+        ''' <summary>A form that SetParent gives a parent window of the host becomes a child control there, as on Windows, and a child has no owner; Mono then gives it a new handle, which the stand-in keeps.</summary>
+        Private ReadOnly Reparent As Reparenter = Function(child, parent)
+                                                      Dim f = TryCast(Control.FromHandle(child), Form), p = Control.FromHandle(parent)
+                                                      If f Is Nothing OrElse p Is Nothing Then Return child
+                                                      Dim shown = f.Visible
+                                                      f.Owner = Nothing
+                                                      f.TopLevel = False
+                                                      p.Controls.Add(f)
+                                                      f.Visible = shown
+                                                      Return f.Handle
+                                                  End Function
+
         ''' <summary>An open drawing's window is a child of the drawing area, as AutoCAD's MDI children are; a closed one has no parent.</summary>
         Friend Sub ParentDocWindow(doc As Document, open As Boolean)
             SetParent(doc.Window.Handle, If(open, Window.Drawing.Handle, IntPtr.Zero))
@@ -117,6 +133,7 @@ Namespace Autodesk.AutoCAD
             ' Mono's X input method crashes on some key events under Xvfb; keys are read without it.
             If Environment.GetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE") Is Nothing Then Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
             Window = New MainForm
+            SetParentHook(Reparent)
             Window.Show()
             Activate()
             System.Windows.Forms.Application.AddMessageFilter(New KeyFilter)

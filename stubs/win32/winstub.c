@@ -3,8 +3,9 @@
  * draw or move windows; real ones where a job depends on them: keyboard hooks are kept and called
  * by the host for each key (CallKeyboardHooks), clipboard listeners are kept and handed to the
  * host (ClipboardListeners), which sends them WM_CLIPBOARDUPDATE when XFixes tells of a set of the
- * clipboard (ClipboardSets). Icons and window DCs are blank GDI+ images of Mono's libgdiplus, so
- * System.Drawing can use the handles. */
+ * clipboard (ClipboardSets); SetParent is handed to the host (SetParentHook), which makes a form
+ * of its own a child control of its new parent. Icons and window DCs are blank GDI+ images of
+ * Mono's libgdiplus, so System.Drawing can use the handles. */
 #include <dlfcn.h>
 #include <stdint.h>
 #include <string.h>
@@ -162,9 +163,14 @@ int GetWindowRect(intptr_t hwnd, RECT *r) { memset(r, 0, sizeof *r); return 1; }
 int ClientToScreen(intptr_t hwnd, POINT *p) { return 1; }
 intptr_t SendMessage(intptr_t hwnd, int msg, intptr_t w, intptr_t l) { return 0; }
 int SetWindowPos(intptr_t hwnd, int after, int x, int y, int cx, int cy, int flags) { return 1; }
+/* The host registers how it makes one of its windows a child of another, as Windows does; it
+ * answers the child's handle, which may be new. */
+static intptr_t (*reparent)(intptr_t child, intptr_t parent);
+void SetParentHook(intptr_t (*fn)(intptr_t, intptr_t)) { reparent = fn; }
 /* Parents are kept for GetParent; a window given no parent is dropped. */
 intptr_t SetParent(intptr_t child, intptr_t parent) {
     int i = 0;
+    if (reparent) child = reparent(child, parent);
     while (i < MAX_SLOTS && parents[i][0] != child) i++;
     if (i == MAX_SLOTS) for (i = 0; i < MAX_SLOTS && parents[i][0]; i++);
     if (i == MAX_SLOTS) return 0;
