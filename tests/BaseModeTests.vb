@@ -12,7 +12,7 @@ Public Class BaseModeTests
     ''' <summary>Where the strip is, whether it and the palette show, whether the drawing area was found, and the tabs (+ marks the checked one).</summary>
     <Runtime.CommandMethod("TABSNOW")>
     Public Shared Sub TabsNow()
-        Host.WriteLine(String.Join(" ", "TABS", Com.TP.Parent.GetType.Name, Com.PureN.Visible, Com.DTP.Visible,
+        Host.WriteLine(String.Join(" ", "TABS", Com.TP.Parent.GetType.Name, Com.PureN.Parent Is Host.Window, Com.PureN.Visible, Com.DTP.Visible,
                                    PureSpace.Common.acClientHwnd = Host.Window.Drawing.Handle,
                                    String.Join(",", Com.TP.DocsPanels.Items.OfType(Of ToolstripButtonWithCloseButton).Select(Function(t) t.HText & If(t.Checked, "+", "")))))
     End Sub
@@ -49,7 +49,7 @@ Public Class BaseModeTests
             If Not acad.WaitForExit(60000) Then acad.Kill()
             said = reading.Result
         End Using
-        Dim tabs = Function(t As String) "命令: TABSNOW" & vbLf & "TABS PureNice True False True " & t & vbLf
+        Dim tabs = Function(t As String) "命令: TABSNOW" & vbLf & "TABS PureNice True True False True " & t & vbLf
         Assert.EndsWith(tabs("a.dwg+") & "命令: OPEN" & vbLf & tabs("a.dwg,b.dwg+") & "命令: CLOSE" & vbLf & tabs("a.dwg+") & "命令: QUIT" & vbLf, said)
     End Sub
 End Class
