@@ -247,8 +247,9 @@ Public Class AboutTab
             ThemeName.Text = "DEFAULT"
             MsgBox("无法加载主题" & Chr(34) & Na & Chr(34) & "，已恢复默认主题。", MsgBoxStyle.Information, "主题")
         End If
-        ' As DocumentsTabPanel_Load sets it after IniThemeICO; the renderer draws the rest from Com.
+        ' As DocumentsTabPanel_Load sets them after IniThemeICO; the renderer draws the rest from Com.
         Com.TP.WorkGroup.Image = Com.WG(0)
+        Com.TP.SetRenderer()
         Com.TP.Refresh()
     End Sub
 
@@ -257,6 +258,7 @@ Public Class AboutTab
         SaveSet("THEMEICO", "DEFAULT")
         ThemeName.Text = "DEFAULT"
         Com.TP.WorkGroup.Image = Com.WG(0)
+        Com.TP.SetRenderer()
         Com.TP.Refresh()
     End Sub
 

@@ -369,9 +369,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
                         ' Puts the drawing's path in a file-drop list, so dropping on another
                         ' target copies the file.
                         DropFile = New DataObject(DataFormats.FileDrop)
-                        Dim files = New System.Collections.Specialized.StringCollection
-                        files.Add(sender.tag.doc.name)
-                        DropFile.SetFileDropList(files)
+                        DropFile.SetData(DataFormats.FileDrop, New String() {sender.tag.doc.name})
 
                         DragTbn = sender
                         DoDragDrop(DropFile, DragDropEffects.Copy)

@@ -308,6 +308,9 @@ Partial Public Class DocumentsTabPanel
     End Sub
 
     Private Sub DocsPanels_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles DocsPanels.DragDrop
+        ' A drop on a tab is the tab's (Mono hands it to the strip).
+        Dim OnTab As ToolStripItem = DocsPanels.GetItemAt(DocsPanels.PointToClient(New Point(e.X, e.Y)))
+        If OnTab IsNot Nothing Then Tbn_DragDrop(OnTab, e) : Exit Sub
         Dim files() As String = CType(e.Data.GetData(DataFormats.FileDrop), String())
         ' TC is the index of the last tab. A drop on the empty part of the strip appends the tab,
         ' so a tab already in last place is left alone.
@@ -433,16 +436,8 @@ Partial Public Class DocumentsTabPanel
 
         ' 右侧留出14px的关闭按钮
         Com.BTpadding = New Padding(0, 0, 15, 0)
-        Dim Rd As New CeMenuStripRenderer(True)
-        DocsPanels.Renderer = Rd
-        MenuBa.Renderer = Rd
-        ExtraCMD.Renderer = Rd
-        MainMenu.DropDown.Renderer = Rd
-        Rmenu.Renderer = Rd
-        CrashFiles.Renderer = Rd
-        ExtraEdit.Renderer = Rd
-        SysDwg.Renderer = Rd
-        RemoteDisk.Renderer = Rd
+        IniThemeICO(ThemeIco, Com.HasRecPen)
+        SetRenderer()
         Crashdeal.DropDown = CrashFiles
 
         ' 文件图标取自系统关联，取不到时用空文件图标
@@ -464,13 +459,28 @@ Partial Public Class DocumentsTabPanel
         End If
         LoadMMSet()
         CheckUp()
-        IniThemeICO(ThemeIco, Com.HasRecPen)
         WorkGroup.Image = Com.WG(0)
         If Com.UseHotKey Then Com.SetHook()
         If NeedInit Then
             Dim IA As New IniApp
             IA.Show()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' 菜单有无左栏随主题的记忆笔（HasRecPen）；载入时及更换主题后调用。
+    ''' </summary>
+    Friend Sub SetRenderer()
+        Dim Rd As New CeMenuStripRenderer(Com.HasRecPen)
+        DocsPanels.Renderer = Rd
+        MenuBa.Renderer = Rd
+        ExtraCMD.Renderer = Rd
+        MainMenu.DropDown.Renderer = Rd
+        Rmenu.Renderer = Rd
+        CrashFiles.Renderer = Rd
+        ExtraEdit.Renderer = Rd
+        SysDwg.Renderer = Rd
+        RemoteDisk.Renderer = Rd
     End Sub
 
     ''' <summary>

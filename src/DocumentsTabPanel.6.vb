@@ -60,6 +60,9 @@ Partial Public Class DocumentsTabPanel
         On Error Resume Next
         ToolTip1.RemoveAll()
         ImgToolTips1.RemoveAll()
+        ' Mono's RemoveAll leaves a tip opened with Show on screen.
+        ToolTip1.Hide(DocsPanels)
+        ImgToolTips1.Hide(DocsPanels)
     End Sub
 
     Private Sub Settings_Click(sender As Object, e As EventArgs) Handles Settings.Click

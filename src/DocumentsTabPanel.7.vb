@@ -284,6 +284,8 @@ Partial Public Class DocumentsTabPanel
     End Sub
 
     Private Sub DocsPanels_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DocsPanels.MouseDown
+        ' A press on a tab is the tab's (Mono raises the strip's events for it too).
+        If DocsPanels.GetItemAt(e.Location) IsNot Nothing Then Exit Sub
         If InAddNewDwgRegion Then DownAddRegion = True : DocsPanels.Refresh()
         If e.Button = Windows.Forms.MouseButtons.Left Then
             OOldP = Control.MousePosition
@@ -292,13 +294,16 @@ Partial Public Class DocumentsTabPanel
     End Sub
 
     Private Sub DocsPanels_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DocsPanels.MouseUp
+        If DocsPanels.GetItemAt(e.Location) IsNot Nothing Then Exit Sub
         CheckTime.Stop()
         If e.Button = Windows.Forms.MouseButtons.Right Then
             SysDwg.Items.Clear()
             Dim Jfiles As String(), Jfile As String
-            ' An empty file drop list gives an empty array, no items, and no menu.
-            ReDim Jfiles(Clipboard.GetFileDropList.Count - 1)
-            Clipboard.GetFileDropList.CopyTo(Jfiles, 0)
+            ' An empty file drop list gives an empty array, no items, and no menu; Mono gives
+            ' Nothing for a clipboard without one.
+            Dim Drops = If(Clipboard.GetFileDropList, New System.Collections.Specialized.StringCollection)
+            ReDim Jfiles(Drops.Count - 1)
+            Drops.CopyTo(Jfiles, 0)
             For Each Jfile In Jfiles
                 If LCase(Jfile).EndsWith(".dwg") AndAlso System.IO.File.Exists(Jfile) Then
                     Dim TMI As ToolStripItem = SysDwg.Items.Add(FileIO.FileSystem.GetName(Jfile)) : TMI.ForeColor = Color.Black : TMI.Tag = Jfile : AddHandler TMI.Click, AddressOf Dwgs_Click

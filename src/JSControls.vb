@@ -40,7 +40,7 @@ Public Class JSControls
 
         ScrList = New CeListBox With {.Dock = DockStyle.Top, .Height = 124, .DrawMode = DrawMode.OwnerDrawFixed, .IntegralHeight = False}
         ScrBox = New ColorTextBox With {.Dock = DockStyle.Fill}
-        ScrBox.Render = New CeMenuStripRenderer(True)
+        ScrBox.Render = New CeMenuStripRenderer(Com.HasRecPen)
 
         ' The last added is docked first, so the bar is on top and the editor fills the rest.
         Me.Controls.Add(ScrBox)

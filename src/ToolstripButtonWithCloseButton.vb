@@ -297,9 +297,12 @@ Public Class ToolstripButtonWithCloseButton
 
     ''' <summary>
     ''' Top-right 14-pixel square in button coordinates. The images are drawn at the same spot in
-    ''' parent coordinates, offset by Bounds.
+    ''' parent coordinates, offset by Bounds. The point is the pointer's, relative to the button, as
+    ''' Windows hands it in the mouse events (Mono hands them in the strip's coordinates).
     ''' </summary>
     Function IsInCloseRegion(loc As Point) As Boolean
+        If Me.Parent Is Nothing Then Return False
+        loc = Me.Parent.PointToClient(Control.MousePosition) - New Size(Me.Bounds.Location)
         If loc.X >= Me.Width - 14 AndAlso loc.Y <= 14 Then
 
             Return True
@@ -322,8 +325,8 @@ Public Class ToolstripButtonWithCloseButton
 
             End Try
             ' Close-box images are drawn straight onto the parent, so a refresh is needed to erase
-            ' them.
-            Me.Parent.Refresh()
+            ' them. A tab that was closed under the pointer has no parent any more.
+            If Me.Parent IsNot Nothing Then Me.Parent.Refresh()
         End If
     End Sub
     Public Sub New()

@@ -259,9 +259,10 @@ Public Class MenuTests
             Ui(Sub() Com.TP.Rmenu.Close())
             Assert.Equal(count, Ui(Function() Com.TP.Rmenu.Items.Count))
         Next
-        RightClick(x)
-        Ui(hover)
-        Choose(Function(p) p.Rmenu.Items.Cast(Of ToolStripItem).Last(Function(i) i.Text = "y.dwg"))
+        ' A user's right click on the tab and the pointer on the item, as Mono hands them.
+        XClick(At(TabOf(x), 5), 3)
+        XMouse(At(Ui(Function() Com.TP.MoreDwgs), 20))
+        XClick(At(Ui(Function() Com.TP.Rmenu.Items.Cast(Of ToolStripItem).Last(Function(i) i.Text = "y.dwg")), 20))
         Assert.True(TabOf(y).Checked)
         Only(Dwg("a.dwg"))
     End Sub

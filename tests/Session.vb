@@ -121,6 +121,33 @@ Public Module Session
         Return Tabs.FirstOrDefault(Function(t) t.Tag.doc.Name = path)
     End Function
 
+    Declare Function XOpenDisplay Lib "libX11.so.6" (n As IntPtr) As IntPtr
+    Declare Function XFlush Lib "libX11.so.6" (d As IntPtr) As Integer
+    Private Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (d As IntPtr, screen As Integer, x As Integer, y As Integer, delay As IntPtr) As Integer
+    Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (d As IntPtr, button As Integer, press As Boolean, delay As IntPtr) As Integer
+    Private ReadOnly Pointer As IntPtr = XOpenDisplay(IntPtr.Zero)
+
+    ''' <summary>The user's pointer, through the X server: it moves to the screen point, then presses or releases the button (1 left, 2 middle, 3 right) when one is given.</summary>
+    Public Sub XMouse(p As Point, Optional button As Integer = 0, Optional press As Boolean = False)
+        XTestFakeMotionEvent(Pointer, -1, p.X, p.Y, IntPtr.Zero)
+        If button > 0 Then XTestFakeButtonEvent(Pointer, button, press, IntPtr.Zero)
+        XFlush(Pointer)
+        Thread.Sleep(150)
+    End Sub
+
+    ''' <summary>A click of the user's at the screen point.</summary>
+    Public Sub XClick(p As Point, Optional button As Integer = 1)
+        XMouse(p)
+        XMouse(p, button, True)
+        XMouse(p, button, False)
+        Settle()
+    End Sub
+
+    ''' <summary>The screen point (x, y) of an item of a strip or menu.</summary>
+    Public Function At(item As ToolStripItem, x As Integer, Optional y As Integer = 5) As Point
+        Return Ui(Function() item.Owner.PointToScreen(item.Bounds.Location + New Size(x, y)))
+    End Function
+
     Public Function AppKey(Optional writable As Boolean = False) As Microsoft.Win32.RegistryKey
         Return Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD DuoTab.dll", writable)
     End Function

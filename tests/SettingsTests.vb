@@ -136,8 +136,17 @@ Public Class SettingsTests
                                                                  f.ThemeName.Text = theme
                                                                  f.ThemeApply.PerformClick()
                                                              End Sub)
+        ' The tab menu's fill by its left edge: the theme's left colour, or the strip's without a RecPen.
+        Dim fill = Function() Ui(Function()
+                                     Using b As New Bitmap(40, 20)
+                                         Com.TP.Rmenu.DrawToBitmap(b, New Rectangle(0, 0, 40, 20))
+                                         Return b.GetPixel(10, 10).ToArgb
+                                     End Using
+                                 End Function)
+        Assert.Equal(Ui(Function() Com.BBclr.ToArgb), fill())
         Try
             Apply(name)
+            Assert.Equal(Color.FromArgb(4, 5, 6).ToArgb, fill())
             Assert.Equal(name, AppKey.GetValue("THEMEICO"))
             Assert.Equal(3, Ui(Function() Com.TP.WorkGroup.Image.Width))
             Assert.Equal(Color.FromArgb(7, 8, 9), Ui(Function() Com.RecPen(2)))
@@ -155,6 +164,7 @@ Public Class SettingsTests
         Assert.Contains("无法加载主题""t2""", TakeMessages())
         Assert.Equal("DEFAULT", AppKey.GetValue("THEMEICO"))
         Assert.False(Ui(Function() Com.HasRecPen OrElse Com.TP.WorkGroup.Image.Width = 3))
+        Assert.Equal(Ui(Function() Com.BBclr.ToArgb), fill())
     End Sub
 
     <Fact>

@@ -10,9 +10,7 @@ Imports Mb = System.Windows.Forms.MouseButtons
 Public Class TabStripTests
     Const Flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
-    Declare Function XOpenDisplay Lib "libX11.so.6" (n As IntPtr) As IntPtr
     Declare Function XSendEvent Lib "libX11.so.6" (d As IntPtr, w As IntPtr, p As Boolean, m As IntPtr, e As Long()) As Integer
-    Declare Function XFlush Lib "libX11.so.6" (d As IntPtr) As Integer
     Declare Function XKeysymToKeycode Lib "libX11.so.6" (d As IntPtr, s As IntPtr) As Byte
     Private Shared ReadOnly Xd As IntPtr = XOpenDisplay(IntPtr.Zero)
 
@@ -37,19 +35,15 @@ Public Class TabStripTests
         Raise(target, name, New MouseEventArgs(btn, 1, x, y, 0))
     End Sub
 
-    ''' <summary>A left click on a tab: the press starts the tab's drag, the button's release ends it.</summary>
+    ''' <summary>A left click on a tab, as Mono hands a user's: the press starts the tab's drag, the button's release ends it.</summary>
     Private Shared Sub LeftClick(tab As ToolstripButtonWithCloseButton, Optional x As Integer = 5)
-        Dim down = GetType(ToolStripItem).GetMethod("OnMouseDown", Flags)
-        Dim r = Host.Window.BeginInvoke(New Action(Sub() down.Invoke(tab, {New MouseEventArgs(Mb.Left, 1, x, 5, 0)})))
-        Threading.Thread.Sleep(300)
-        SendX(5, 1, &H100)
-        Host.Window.EndInvoke(r)
-        Mouse(tab, "OnMouseUp", Mb.Left, x)
+        XClick(At(tab, x))
     End Sub
 
     Private Shared Sub CtrlClick(ParamArray tabs As ToolstripButtonWithCloseButton())
         Dim key = XKeysymToKeycode(Xd, New IntPtr(&HFFE3))
         For Each t In tabs
+            XMouse(At(t, 5))
             SendX(2, key, 0)
             Mouse(t, "OnMouseDown", Mb.Left, 5)
             Mouse(t, "OnMouseUp", Mb.Left, 5)
@@ -57,11 +51,8 @@ Public Class TabStripTests
         Next
     End Sub
 
-    Private Shared Sub CloseBox(tab As ToolstripButtonWithCloseButton, Optional btn As Mb = Mb.Left)
-        Dim x = Ui(Function() tab.Width - 5)
-        Mouse(tab, "OnMouseDown", btn, x)
-        Mouse(tab, "OnMouseUp", btn, x)
-        Settle()
+    Private Shared Sub CloseBox(tab As ToolstripButtonWithCloseButton, Optional btn As Integer = 1)
+        XClick(At(tab, Ui(Function() tab.Width - 5)), btn)
     End Sub
 
     ''' <summary>The window a ToolTip shows (Mono keeps it in tooltip_window).</summary>
@@ -117,11 +108,13 @@ Public Class TabStripTests
         Assert.Equal(b, Ui(Function() TipWindow(Com.TP.ToolTip1).Text))
         Assert.True(Ui(Function() TipWindow(Com.TP.ImgToolTips1).Visible))
         Assert.Same(TabOf(b).Tag.thum, Ui(Function() GetType(DocumentsTabPanel).GetField("HBitmap", Flags).GetValue(Com.TP)))
+        Raise(TabOf(b), "OnMouseLeave")
+        Assert.False(Ui(Function() TipWindow(Com.TP.ToolTip1).Visible Or TipWindow(Com.TP.ImgToolTips1).Visible))
 
         CtrlClick(TabOf(b))
         Assert.True(TabOf(b).Choosed And TabOf(b).Checked)
         Assert.Equal(a, Active)
-        CloseBox(TabOf(c), Mb.Middle)
+        CloseBox(TabOf(c), 2)
         Assert.NotNull(TabOf(c))
 
         ' The version icon is drawn as the strip's renderer draws a tab's image (the icons are blank).
@@ -153,10 +146,10 @@ Public Class TabStripTests
         TabOf(b).CloseLock = True
         LeftClick(TabOf(b), Ui(Function() TabOf(b).Width - 5))
         Ui(Sub() Com.TP.MidClose = True)
-        CloseBox(TabOf(b), Mb.Middle)
+        CloseBox(TabOf(b), 2)
         Assert.NotNull(TabOf(b))
         TabOf(b).CloseLock = False
-        CloseBox(TabOf(b), Mb.Middle)
+        CloseBox(TabOf(b), 2)
         Ui(Sub() Com.TP.MidClose = False)
         Assert.Null(TabOf(b))
         Only(a)
@@ -168,24 +161,24 @@ Public Class TabStripTests
         Only(a)
         Dim strip = Ui(Function() Com.TP.DocsPanels), menu = Ui(Function() Com.TP.SysDwg)
         Dim x = Ui(Function() TabOf(a).Bounds.Right + 10)
-        Mouse(strip, "OnMouseMove", Mb.None, x)
-        Mouse(strip, "OnMouseDown", Mb.Left, x)
-        Mouse(strip, "OnMouseUp", Mb.Left, x)
+        Dim onStrip = Function(dx As Integer) Ui(Function() strip.PointToScreen(New Point(x + dx, 5)))
+        XClick(onStrip(0))
         Assert.Matches("^Drawing\d+\.dwg$", Active)
         Assert.Equal(2, Tabs.Count)
 
         IO.File.WriteAllText(txt, "")
         Ui(Sub() Clipboard.SetFileDropList(New StringCollection From {c, txt, IO.Path.Combine(Dir, "none.dwg")}))
-        Mouse(strip, "OnMouseUp", Mb.Right, x + 50)
+        XClick(onStrip(300), 3)
         Ui(Sub() Clipboard.Clear())
         Assert.Equal({"t1.dwg"}, Ui(Function() menu.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray))
         PickFirst(menu)
         Assert.Equal(c, Active)
 
         Only(a)
-        Mouse(strip, "OnMouseDown", Mb.Left, x + 50)
+        XMouse(onStrip(50))
+        XMouse(onStrip(50), 1, True)
         Assert.True(WaitFor(Function() menu.Visible, 2000))
-        Mouse(strip, "OnMouseUp", Mb.Left, x + 50)
+        XMouse(onStrip(50), 1, False)
         Assert.Equal("t1.dwg", Ui(Function() menu.Items(0).Text))
         PickFirst(menu)
         Assert.Equal(c, Active)
@@ -256,6 +249,17 @@ Public Class TabStripTests
         LeftClick(TabOf(c))
         drop(Ui(Function() Com.TP.DocsPanels), c)
         Assert.Equal("a.dwg t1.dwg t3.dwg t2.dwg", names())
+
+        ' A user's drag: Mono hands the drop to the strip, which gives it to the tab under the pointer.
+        Dim from = At(TabOf(d), 5), onto = At(TabOf(a), 5)
+        XMouse(from)
+        XMouse(from, 1, True)
+        For s = 1 To 4
+            XMouse(New Point(from.X + (onto.X - from.X) * s \ 4, from.Y))
+        Next
+        XMouse(onto, 1, False)
+        Settle()
+        Assert.Equal("t3.dwg a.dwg t1.dwg t2.dwg", names())
         Only(a)
     End Sub
 
