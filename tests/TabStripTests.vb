@@ -175,6 +175,10 @@ Public Class TabStripTests
         Assert.Equal(c, Active)
 
         Only(a)
+        ' With no file list on the clipboard the right click lists nothing and throws nothing.
+        Dim heard = Ui(Function() Host.Window.History.TextLength)
+        XClick(onStrip(300), 3)
+        Assert.Equal("", Ui(Function() Host.Window.History.Text.Substring(heard)))
         XMouse(onStrip(50))
         XMouse(onStrip(50), 1, True)
         Assert.True(WaitFor(Function() menu.Visible, 2000))
