@@ -54,9 +54,9 @@ Public Class ClipLabel
         SetStyle(ControlStyles.UserPaint, True)
         AutoEllipsis = True
 
-        ' For drawing data the thumbnail is built on a worker thread that calls Refresh on
-        ' this control, and this setting turns off the cross-thread check that would otherwise
-        ' raise there.
+        ' For drawing data the thumbnail is built on a worker thread, which hands the snapshot
+        ' and the refresh back to this (the UI) thread. This setting turns off the cross-thread
+        ' check for every control.
         Control.CheckForIllegalCrossThreadCalls = False
 
         AutoSize = False
@@ -76,7 +76,7 @@ Public Class ClipLabel
                     ' MySnapShot stays Nothing until the worker finishes, and until then
                     ' OnPaint shows only the black square.
                     Dim T As New System.Threading.Thread(AddressOf getViewImg)
-                    T.Start(New Object() {Img})
+                    T.Start(New Object() {Img, System.Threading.SynchronizationContext.Current})
                 End If
             Case ClipBoardContent.ClipStyle.Text
                 MySnapShot = StrechImg(My.Resources.invoice)
@@ -190,8 +190,12 @@ Public Class ClipLabel
         Dim CloneRect As New Rectangle(ActLeft.X, ActLeft.Y, ActWidth, ActHeight)
         Dim format As Imaging.PixelFormat = Img0.PixelFormat
         Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, format)
-        MySnapShot = StrechImg(cloneBitmap, True)
-        Refresh()
+        Dim Snap As Bitmap = StrechImg(cloneBitmap, True)
+        ' The snapshot is set and painted on the UI thread that created this item.
+        CType(Ob(1), System.Threading.SynchronizationContext).Post(Sub()
+                                                                        MySnapShot = Snap
+                                                                        Refresh()
+                                                                    End Sub, Nothing)
     End Sub
     ''' <summary>
     ''' Returns a corner colour that matches an earlier-checked corner. If all four corners

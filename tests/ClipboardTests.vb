@@ -113,7 +113,7 @@ Public Class ClipboardTests
         Dim p = Palette()
         Dim copy = Sub(data As Object)
                        Ui(Sub()
-                              If TypeOf data Is String Then Clipboard.SetText(data) Else Clipboard.SetImage(data)
+                              If TypeOf data Is String Then Clipboard.SetText(data) Else If TypeOf data Is DataObject Then Clipboard.SetDataObject(data, True) Else Clipboard.SetImage(data)
                               Host.ClipboardChanged()
                           End Sub)
                    End Sub
@@ -153,6 +153,18 @@ Public Class ClipboardTests
             Raise(newest, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, newest.Width - 5, 5, 0))
             Raise(newest, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, newest.Width - 5, 5, 0))
             Assert.Equal("n29", Items(p.FlowLayoutPanel1)(0))
+
+            ' A drawing item's thumbnail is set and refreshed on the UI thread, never from its worker.
+            Dim uiThread = Ui(Function() Threading.Thread.CurrentThread), offUi = 0, onUi = 0
+            Dim hook As ControlEventHandler = Sub(s, e) AddHandler e.Control.Invalidated, Sub() If Threading.Thread.CurrentThread Is uiThread Then onUi += 1 Else offUi += 1
+            Ui(Sub() AddHandler p.FlowLayoutPanel1.ControlAdded, hook)
+            Dim drawing As New DataObject(CommonUse.Fs, "Line 0,0 1,1")
+            drawing.SetImage(New Bitmap(1600, 1200))
+            copy(drawing)
+            Drain()
+            Ui(Sub() RemoveHandler p.FlowLayoutPanel1.ControlAdded, hook)
+            Assert.Equal({0, True}, {offUi, onUi > 0})
+            Assert.Equal("AutoCAD图元", Items(p.FlowLayoutPanel1)(0))
             Raise(p.ClearAllClip, "OnClick")
             Assert.Equal("双击要粘贴的项", Ui(Function() p.TitleLabel1.MyText))
         Finally
