@@ -32,5 +32,12 @@ Friend Class ClipApi
     Public Shared Function ChangeClipboardChain(ByVal hWndRemove As System.IntPtr, ByVal hWndNewNext As System.IntPtr) As Boolean
 
     End Function
+
+    ''' <summary>
+    ''' A viewer in the chain passes WM_DRAWCLIPBOARD and WM_CHANGECBCHAIN on to the next viewer.
+    ''' </summary>
+    <DllImport("user32.dll")>
+    Public Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+    End Function
 #End Region
 End Class

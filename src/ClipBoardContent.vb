@@ -105,9 +105,15 @@ Public Class ClipBoardContent
     ''' <summary>
     ''' &amp;H31D is WM_CLIPBOARDUPDATE, sent to windows registered with AddClipboardFormatListener.
     ''' &amp;H308 further down is WM_DRAWCLIPBOARD, sent through the older clipboard viewer chain.
-    ''' Each branch reacts only to the message of the mechanism that Load registered.
+    ''' Each branch reacts only to the message of the mechanism that Load registered. In the chain,
+    ''' WM_DRAWCLIPBOARD is passed on to the next viewer, and WM_CHANGECBCHAIN (&amp;H30D) either
+    ''' names the viewer after a removed next one or is passed on.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+        If OSVersion < 6 AndAlso m.Msg = &H308 Then ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
+        If OSVersion < 6 AndAlso m.Msg = &H30D Then
+            If m.WParam = nextClipboardViewer Then nextClipboardViewer = m.LParam Else ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
+        End If
         If Unistalled Then
             MyBase.WndProc(m)
             Exit Sub
