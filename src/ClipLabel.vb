@@ -142,23 +142,33 @@ Public Class ClipLabel
         Catch ex As Exception
 
         End Try
-        G.DrawLine(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, Height - 1, Width - 2, Height - 1)
+        Dim LinePen As New Pen(Color.FromArgb(139, 139, 139))
+        G.DrawLine(LinePen, 0, Height - 1, Width - 2, Height - 1)
         Select Case MS
             Case MouseState.MouseEnter
-                G.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, 0, Width - 1, Height - 1)
+                G.DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
                 If Not InClearAct Then
-                    G.DrawImage(My.Resources.ClearNone, Width - 18, 0, 18, 18)
+                    Using ClearImg As Bitmap = My.Resources.ClearNone
+                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
+                    End Using
                 Else
-                    G.DrawImage(My.Resources.ClearOn, Width - 18, 0, 18, 18)
+                    Using ClearImg As Bitmap = My.Resources.ClearOn
+                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
+                    End Using
                 End If
             Case MouseState.MouseDown
-                G.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, 0, Width - 1, Height - 1)
+                G.DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
                 If Not InClearAct Then
-                    G.DrawImage(My.Resources.ClearNone, Width - 18, 0, 18, 18)
+                    Using ClearImg As Bitmap = My.Resources.ClearNone
+                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
+                    End Using
                 Else
-                    G.DrawImage(My.Resources.ClearDown, Width - 18, 0, 18, 18)
+                    Using ClearImg As Bitmap = My.Resources.ClearDown
+                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
+                    End Using
                 End If
         End Select
+        LinePen.Dispose()
     End Sub
     Private ImgW As Integer
     Private ImgH As Integer
@@ -183,7 +193,7 @@ Public Class ClipLabel
         ' Edges are found on the small thumbnail and multiplied back. With a ratio of 5, an
         ' opaque column found at 10 becomes x 50 in the full image.
         Dim ActLeft As New Point With {.X = Me.GetLeft(ImgThum) * RateSizeR, .Y = Me.GetUp(ImgThum) * RateSizeR}
-        Dim ActRight As New Point With {.X = Me.GetRight(ImgThum) * RateSizeR, .Y = Me.GetBottom(ImgThum) * RateSizeR}
+        Dim ActRight As New Point With {.X = Math.Min(Img0.Width, Me.GetRight(ImgThum) * RateSizeR), .Y = Math.Min(Img0.Height, Me.GetBottom(ImgThum) * RateSizeR)}
         Dim ActWidth As Int32 = ActRight.X - ActLeft.X
         Dim ActHeight As Int32 = ActRight.Y - ActLeft.Y
         Dim ImgOp As New Bitmap(ActWidth, ActHeight)
@@ -191,6 +201,9 @@ Public Class ClipLabel
         Dim format As Imaging.PixelFormat = Img0.PixelFormat
         Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, format)
         Dim Snap As Bitmap = StrechImg(cloneBitmap, True)
+        ImgOp.Dispose()
+        ImgThum.Dispose()
+        cloneBitmap.Dispose()
         ' The snapshot is set and painted on the UI thread that created this item.
         CType(Ob(1), System.Threading.SynchronizationContext).Post(Sub()
                                                                         MySnapShot = Snap
@@ -244,14 +257,14 @@ Public Class ClipLabel
         Return 0
     End Function
     ''' <summary>
-    ''' Returns one past the last opaque column, capped at ImgW - 1. A fully transparent image
-    ''' gives ImgW - 1.
+    ''' Returns one past the last opaque column, at most ImgW. A fully transparent image gives
+    ''' ImgW - 1.
     ''' </summary>
     Public Function GetRight(ByVal imgs As Bitmap) As Integer
         For j = ImgW - 1 To 0 Step -1
             For i = ImgH - 1 To 0 Step -1
                 If imgs.GetPixel(j, i).A <> 0 Then
-                    Return Math.Min(ImgW - 1, j + 1)
+                    Return Math.Min(ImgW, j + 1)
                 End If
             Next
         Next
@@ -261,7 +274,7 @@ Public Class ClipLabel
         For i = ImgH - 1 To 0 Step -1
             For j = 0 To ImgW - 1
                 If imgs.GetPixel(j, i).A <> 0 Then
-                    Return Math.Min(ImgH - 1, i + 1)
+                    Return Math.Min(ImgH, i + 1)
                 End If
             Next
         Next
@@ -302,6 +315,7 @@ Public Class ClipLabel
             Next
         End If
         g.Dispose()
+        imgS.Dispose()
         Return ImgX
 
     End Function
@@ -330,6 +344,7 @@ Public Class ClipLabel
             g.DrawImage(imgS, CSng((90 - dW * RateDis) / 2), 0, CSng(dW * RateDis), 90)
         End If
         g.Dispose()
+        imgS.Dispose()
         Return ImgX
     End Function
 
