@@ -269,7 +269,7 @@ Public Class ClipBoardContent
 
         NewClip.Text = Text
         If FlowLayoutPanel1.Controls.Count = 24 Then
-            FlowLayoutPanel1.Controls.RemoveAt(23)
+            FlowLayoutPanel1.Controls(23).Dispose()
         End If
         FlowLayoutPanel1.Controls.Add(NewClip)
         ' SetChildIndex 0 puts the newest item first in flow order.
@@ -288,7 +288,9 @@ Public Class ClipBoardContent
         End If
     End Sub
     Private Sub RecButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllClip.Click
+        Dim Lcon As List(Of Control) = FlowLayoutPanel1.Controls.Cast(Of Control)().ToList()
         FlowLayoutPanel1.Controls.Clear()
+        Lcon.ForEach(Sub(c) c.Dispose())
     End Sub
 
 
@@ -505,7 +507,7 @@ Public Class ClipBoardContent
                 If TableLayoutPanel1.Height - 78 >= 0 Then
                     TableLayoutPanel1.RowStyles(2).Height = TableLayoutPanel1.Height - 78
                 Else
-                    TableLayoutPanel1.RowStyles(2).Height = Math.Max(CommonUse.ClipBoardHeight, 0)
+                    TableLayoutPanel1.RowStyles(2).Height = Math.Max(TableLayoutPanel1.Height - 78, 0)
                 End If
 
             Else
@@ -606,6 +608,8 @@ Public Class ClipBoardContent
                     TitleLabel2.MyText = "保存的选择集 - " & Acount
                 End If
                 WholeSelect += 1
+            Else
+                nameget.Dispose()
             End If
         End If
 
