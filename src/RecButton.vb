@@ -21,7 +21,9 @@ Public Class RecButton
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
         MyBase.OnPaintBackground(e)
-        e.Graphics.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(162, 162, 162))), 0, 0, Width - 1, Height - 1)
+        Using P As New Pen(Color.FromArgb(162, 162, 162))
+            e.Graphics.DrawRectangle(P, 0, 0, Width - 1, Height - 1)
+        End Using
 
     End Sub
     Public Sub New()
