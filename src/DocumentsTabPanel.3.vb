@@ -51,10 +51,12 @@ Partial Public Class DocumentsTabPanel  '边缘面板
             tbn.Margin = New Padding(0)
             tbn.Padding = BTpadding
             DocsPanels.Items.Add(tbn)                                   '添加至列表
-            tbn.ActiveDoc = True                                        '激活选择必须在添加列表以后
-            tbn.Checked = True
+            If Doc Is b Then
+                tbn.ActiveDoc = True                                    '激活选择必须在添加列表以后
+                tbn.Checked = True
+                ActiveTbn = tbn
+            End If
             tbn.AutoToolTip = False
-            ActiveTbn = tbn
 
             AddHandler Doc.Database.ObjectModified, AddressOf Nots      '添加文档关联事件
             AddHandler Doc.CommandEnded, AddressOf Sats                 '添加文档关联事件
