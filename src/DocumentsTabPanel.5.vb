@@ -543,7 +543,8 @@ Partial Public Class DocumentsTabPanel
         Dim LL As Int16 = CShort(crashs.GetValueNames.Length)
         If LL = 0 Then
             Crashdeal.Enabled = False
-        ElseIf LL = 1 Then
+        ElseIf LL = 1 AndAlso Not crashs.GetValueNames()(0).Contains(":") Then
+            ' A single name that is a path is listed by the loop below, as several are.
             Dim V() As String = crashs.GetValueNames()
             If Not V(0).Contains(":") Then
                 Crashdeal.Enabled = False

@@ -290,7 +290,6 @@ Public Class MenuTests
         Choose(Function(p) p.SaveAll)
         Assert.True(Changed(m7))
         Assert.Equal("m7.dwg", TabOf(m7).Text)
-
         Only(Dwg("a.dwg"), m7, m8)
         Change(m8)
         Choose(Function(p) p.CloseNotSave)
@@ -355,6 +354,26 @@ Public Class MenuTests
             Ui(Sub() p.Dispose())
         End Try
         Only(Dwg("a.dwg"))
+
+        ' Exactly one such drawing is offered as well.
+        crash = AppKey(True).OpenSubKey("CrashDeal", True)
+        Dim kept = crash.GetValueNames
+        crash.SetValue(c1, "Opened")
+        For Each n In kept
+            crash.DeleteValue(n)
+        Next
+        p = NextStart()
+        Try
+            Assert.Equal({"c1.dwg"}, listed())
+            Assert.True(Ui(Function() p.Crashdeal.Enabled))
+        Finally
+            crash = AppKey(True).OpenSubKey("CrashDeal", True)
+            For Each n In kept
+                crash.SetValue(n, "Opened")
+            Next
+            crash.DeleteValue(c1)
+            Ui(Sub() p.Dispose())
+        End Try
     End Sub
 
     <Fact>
