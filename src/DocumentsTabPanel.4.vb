@@ -406,9 +406,16 @@ Partial Public Class DocumentsTabPanel
 
                     ' The document is locked for the save, because this runs from a UI event and
                     ' not from inside a command.
-                    Using adot.LockDocument()
-                        adot.AcadDocument.Save()
-                    End Using
+                    Try
+                        Using adot.LockDocument()
+                            adot.AcadDocument.Save()
+                        End Using
+                    Catch ex As Exception
+                        ' A failed direct save is handed to QSAVE, as in SaveMe_Click; the tab
+                        ' keeps its "*" until that save is done.
+                        adot.SendStringToExecute("qsave ", True, False, False)
+                        Continue For
+                    End Try
 
                 Else
                     adot.SendStringToExecute("save ", True, False, False)

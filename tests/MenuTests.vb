@@ -290,6 +290,19 @@ Public Class MenuTests
         Choose(Function(p) p.SaveAll)
         Assert.True(Changed(m7))
         Assert.Equal("m7.dwg", TabOf(m7).Text)
+        ' A locked file fails the direct save: the tab keeps its "*" and QSAVE saves it once the lock is gone.
+        IO.File.WriteAllText(m7, "AC1015" & vbLf)
+        Change(m7)
+        Dim lock As New IO.FileStream(m7, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+        Assert.EndsWith("*", Ui(Function()
+                                    Com.TP.SaveAll.PerformClick()
+                                    lock.Dispose()
+                                    Return TabOf(m7).Text
+                                End Function))
+        Settle()
+        Assert.True(Changed(m7))
+        Assert.Equal("m7.dwg", TabOf(m7).Text)
+
         Only(Dwg("a.dwg"), m7, m8)
         Change(m8)
         Choose(Function(p) p.CloseNotSave)
