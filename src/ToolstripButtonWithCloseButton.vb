@@ -216,9 +216,10 @@ Public Class ToolstripButtonWithCloseButton
         Try
             Do While IB
 
-                Dim g As System.Drawing.Graphics = Me.GetCurrentParent.CreateGraphics
+                Using g As System.Drawing.Graphics = Me.GetCurrentParent.CreateGraphics
 
-                g.DrawImage(Com.CloseB(2), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
+                    g.DrawImage(Com.CloseB(2), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
+                End Using
             Loop
         Catch ex As Exception
 
@@ -265,6 +266,7 @@ Public Class ToolstripButtonWithCloseButton
                 g.DrawImage(Com.CloseB(0), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
                 IC = False
             End If
+            g.Dispose()
             ' Clearing IB stops the Drawme loop even if Abort fails.
             IB = False
             Try
@@ -292,6 +294,7 @@ Public Class ToolstripButtonWithCloseButton
                 g.DrawImage(Com.CloseB(0), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
                 IC = False
             End If
+            g.Dispose()
         End If
     End Sub
 
