@@ -30,13 +30,17 @@ Public Class CeMenuStripRenderer
         If ts.IsDropDown Then
             ' Starts 28 pixels in, just past the 27-pixel left column filled in
             ' OnRenderToolStripBackground when Hasleft is set.
-            e.Graphics.DrawLine(New Pen(Com.RecPen(0), 1), ts.ClientRectangle.X + 28, ts.ClientRectangle.Y + 2, ts.ClientRectangle.Width - 4, ts.ClientRectangle.Y + 2)
+            Using pn As New Pen(Com.RecPen(0), 1)
+                e.Graphics.DrawLine(pn, ts.ClientRectangle.X + 28, ts.ClientRectangle.Y + 2, ts.ClientRectangle.Width - 4, ts.ClientRectangle.Y + 2)
+            End Using
         Else
-            If ts.LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow Then
-                e.Graphics.DrawLine(New Pen(Com.RecPen(0), 1), ts.ClientRectangle.X + 2, ts.ClientRectangle.Y, ts.ClientRectangle.X + 2, ts.ClientRectangle.Height)
-            Else
-                e.Graphics.DrawLine(New Pen(Com.RecPen(0), 1), ts.ClientRectangle.X, ts.ClientRectangle.Y + 2, ts.ClientRectangle.Width - 4, ts.ClientRectangle.Y + 2)
-            End If
+            Using pn As New Pen(Com.RecPen(0), 1)
+                If ts.LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow Then
+                    e.Graphics.DrawLine(pn, ts.ClientRectangle.X + 2, ts.ClientRectangle.Y, ts.ClientRectangle.X + 2, ts.ClientRectangle.Height)
+                Else
+                    e.Graphics.DrawLine(pn, ts.ClientRectangle.X, ts.ClientRectangle.Y + 2, ts.ClientRectangle.Width - 4, ts.ClientRectangle.Y + 2)
+                End If
+            End Using
         End If
         MyBase.OnRenderSeparator(e)
     End Sub
@@ -49,13 +53,19 @@ Public Class CeMenuStripRenderer
                 ' Only the 27-pixel left column is filled here. The rest of the menu shows the
                 ' BackColor set just above. The height is one short so the border drawn below
                 ' covers the last row.
-                e.Graphics.FillRectangle(New SolidBrush(Com.RecPen(1)), ts.ClientRectangle.X, ts.ClientRectangle.Y, 27, ts.ClientRectangle.Height - 1)
+                Using br As New SolidBrush(Com.RecPen(1))
+                    e.Graphics.FillRectangle(br, ts.ClientRectangle.X, ts.ClientRectangle.Y, 27, ts.ClientRectangle.Height - 1)
+                End Using
             Else
-                e.Graphics.FillRectangle(New SolidBrush(Com.BBclr), ts.ClientRectangle.X, ts.ClientRectangle.Y, ts.ClientRectangle.Width, ts.ClientRectangle.Height)
+                Using br As New SolidBrush(Com.BBclr)
+                    e.Graphics.FillRectangle(br, ts.ClientRectangle.X, ts.ClientRectangle.Y, ts.ClientRectangle.Width, ts.ClientRectangle.Height)
+                End Using
             End If
             ' Width and height are reduced by one so the right and bottom edges of the border fall
             ' inside the client area.
-            e.Graphics.DrawRectangle(New Pen(Com.RecPen(0), 1), ts.ClientRectangle.X, ts.ClientRectangle.Y, ts.ClientRectangle.Width - 1, ts.ClientRectangle.Height - 1)
+            Using pn As New Pen(Com.RecPen(0), 1)
+                e.Graphics.DrawRectangle(pn, ts.ClientRectangle.X, ts.ClientRectangle.Y, ts.ClientRectangle.Width - 1, ts.ClientRectangle.Height - 1)
+            End Using
         End If
         MyBase.OnRenderToolStripBackground(e)
     End Sub
@@ -68,7 +78,9 @@ Public Class CeMenuStripRenderer
         ' Items tagged "T" get a flat fill with no pressed or hover images. An item with no Tag
         ' compares as not equal and takes the Else branch.
         If Ite.Tag = "T" Then
-            e.Graphics.FillRectangle(New System.Drawing.SolidBrush(Com.RecPen(1)), e.ToolStrip.ClientRectangle.X + 2, e.ToolStrip.ClientRectangle.Y, e.Item.Bounds.Width - 4, e.Item.Bounds.Height)
+            Using br As New System.Drawing.SolidBrush(Com.RecPen(1))
+                e.Graphics.FillRectangle(br, e.ToolStrip.ClientRectangle.X + 2, e.ToolStrip.ClientRectangle.Y, e.Item.Bounds.Width - 4, e.Item.Bounds.Height)
+            End Using
         Else
             If Ite.Pressed Then
                 Try
@@ -106,7 +118,9 @@ Public Class CeMenuStripRenderer
         MyBase.OnRenderMenuItemBackground(e)
     End Sub
     Protected Overrides Sub OnRenderImageMargin(ByVal e As System.Windows.Forms.ToolStripRenderEventArgs)
-        e.Graphics.FillRectangle(New SolidBrush(Com.RecPen(1)), e.ConnectedArea)
+        Using br As New SolidBrush(Com.RecPen(1))
+            e.Graphics.FillRectangle(br, e.ConnectedArea)
+        End Using
         MyBase.OnRenderImageMargin(e)
     End Sub
 
@@ -148,9 +162,9 @@ Public Class CeMenuStripRenderer
                     e.Graphics.DrawImage(Com.ML, e.ToolStrip.ClientRectangle.X + 1 + Com.LL.Width, e.ToolStrip.ClientRectangle.Y, e.Item.Bounds.Width - 2 - Com.LL.Width - Com.RL.Width, e.Item.Bounds.Height)
                     e.Graphics.DrawImage(Com.RL, e.ToolStrip.ClientRectangle.X + e.Item.Bounds.Width - 1 - Com.RL.Width, e.ToolStrip.ClientRectangle.Y, Com.RL.Width, e.Item.Bounds.Height)
                 Else
-                    e.Graphics.DrawImage(Com.LL2, e.ToolStrip.ClientRectangle.X + 1, e.ToolStrip.ClientRectangle.Y, Com.LL.Width, e.Item.Bounds.Height)
-                    e.Graphics.DrawImage(Com.ML2, e.ToolStrip.ClientRectangle.X + 1 + Com.LL.Width, e.ToolStrip.ClientRectangle.Y, e.Item.Bounds.Width - 2 - Com.LL.Width - Com.RL.Width, e.Item.Bounds.Height)
-                    e.Graphics.DrawImage(Com.RL2, e.ToolStrip.ClientRectangle.X + e.Item.Bounds.Width - 1 - Com.RL.Width, e.ToolStrip.ClientRectangle.Y, Com.RL.Width, e.Item.Bounds.Height)
+                    e.Graphics.DrawImage(Com.LL2, e.ToolStrip.ClientRectangle.X + 1, e.ToolStrip.ClientRectangle.Y, Com.LL2.Width, e.Item.Bounds.Height)
+                    e.Graphics.DrawImage(Com.ML2, e.ToolStrip.ClientRectangle.X + 1 + Com.LL2.Width, e.ToolStrip.ClientRectangle.Y, e.Item.Bounds.Width - 2 - Com.LL2.Width - Com.RL2.Width, e.Item.Bounds.Height)
+                    e.Graphics.DrawImage(Com.RL2, e.ToolStrip.ClientRectangle.X + e.Item.Bounds.Width - 1 - Com.RL2.Width, e.ToolStrip.ClientRectangle.Y, Com.RL2.Width, e.Item.Bounds.Height)
                 End If
                 ' The red marker for the chosen tab is drawn last, over the checked background. It
                 ' uses fixed insets: for an item 100 wide, the left cap is at x+1 (2 wide), the
@@ -281,9 +295,13 @@ Public Class CePanel
         MyBase.OnPaint(e)
         ' A disabled panel always gets a grey border, whatever OutColor is.
         If Me.Enabled Then
-            e.Graphics.DrawRectangle(New Pen(OColor), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using pn As New Pen(OColor)
+                e.Graphics.DrawRectangle(pn, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         Else
-            e.Graphics.DrawRectangle(New Pen(Brushes.Gray), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using pn As New Pen(Brushes.Gray)
+                e.Graphics.DrawRectangle(pn, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         End If
 
     End Sub
