@@ -291,7 +291,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
     ''' </summary>
     Private Sub GetThum()
         If IsShowThum Then
-            Dim thu As New Bitmap(132, 132)
+            Dim thu As Bitmap
             Dim doc = Application.DocumentManager.MdiActiveDocument '获取当前文档
             thu = doc.CapturePreviewImage(132, 132)
             ' Only the active drawing's tab gets the new preview; the other tabs keep their

@@ -246,6 +246,7 @@ Partial Public Class DocumentsTabPanel
         P.Offset(-2, 1)
 
         G.DrawImage(My.Resources.ReOrder, P.X, P.Y, 4, 20)
+        G.Dispose()
     End Sub
 
     Private Sub Tbn_DragLeave(sender As Object, e As System.EventArgs) Handles DocsPanels.DragLeave
@@ -369,6 +370,7 @@ Partial Public Class DocumentsTabPanel
         Dim P As Point = B.Bounds.Location
         P.Offset(B.Width - 1, 1)
         G.DrawImage(My.Resources.ReOrder, P.X, P.Y, 4, 20)
+        G.Dispose()
 
     End Sub
 
@@ -510,7 +512,7 @@ Partial Public Class DocumentsTabPanel
         ReG.SetValue("HideMenu", IIf(HideMenu, 1, 0))
         ' One screen pixel, 3 px below the panel's height, is sampled so the bars match the color
         ' drawn around them. The result depends on what is on screen at that moment.
-        Dim P As Point = Me.PointToScreen(Me.Location)
+        Dim P As Point = Me.PointToScreen(Point.Empty)
         Dim bp As New Bitmap(1, 1)
         Dim G As Graphics = Graphics.FromImage(bp)
         Dim B As New System.Drawing.Size(1, 1)

@@ -126,7 +126,7 @@ Partial Public Class DocumentsTabPanel
             For rr As Short = 0 To WgsN% - 1
                 ' A drawing that is already pinned is not written again. The code goes straight to
                 ' the animation and message.
-                If docnameA = DocsReg.GetValue(TarBs(rr)) Then GoTo 34900
+                If docnameA = DocsReg.GetValue(TarBs(rr)) Then DocsReg.Close() : GoTo 34900
             Next rr
             ' The value name is "Stick" plus the current value count in three digits. With 4
             ' existing values, the new name is "Stick004".
@@ -150,7 +150,7 @@ Partial Public Class DocumentsTabPanel
                     Dim TarBs$() = DocsReg.GetValueNames
                     Dim WgsN% = TarBs.Length
                     For yy As Short = 0 To WgsN% - 1
-                        If docnameA = DocsReg.GetValue(TarBs(yy)) Then GoTo 34800
+                        If docnameA = DocsReg.GetValue(TarBs(yy)) Then DocsReg.Close() : GoTo 34800
                     Next yy
                     DocsReg.SetValue("Stick" & Format((WgsN%), "000"), docnameA)
                     DocsReg.Close()
@@ -200,11 +200,13 @@ Partial Public Class DocumentsTabPanel
             Case MsgBoxResult.No
                 DOC.CloseAndDiscard()
             Case MsgBoxResult.Cancel
+                TA_k.Close()
                 Exit Sub
         End Select
 ' This point is reached only after the drawing has been closed in this session, either saved or
 ' discarded.
 CrePro:
+        TA_k.Close()
         TA_k = My.Computer.Registry.LocalMachine.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey)
         Dim pp$ = TA_k.GetValue("AcadLocation") & "\acad.exe"
         TA_k.Close()

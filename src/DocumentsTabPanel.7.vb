@@ -367,9 +367,10 @@ Partial Public Class DocumentsTabPanel
         If MMS Is Nothing Then MMS = New MouseMenuSettting : MMS.Show(Me) Else MMS.WindowState = FormWindowState.Normal : MMS.Focus()
     End Sub
     Private Sub LoadMMSet()
+        Dim MMR As Microsoft.Win32.RegistryKey = Nothing
         Try
             ' Any missing key or value throws, and the catch leaves earlier settings unchanged.
-            Dim MMR As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\MouseMenu", True)
+            MMR = My.Computer.Registry.CurrentUser.OpenSubKey(HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\MouseMenu", True)
             MMPos = MMR.GetValue("Loction")
             MM_Max = MMR.GetValue("RowCount")
             MM_CPos = MMR.GetValue("CommonCommand")
@@ -383,7 +384,7 @@ Partial Public Class DocumentsTabPanel
             Next
             MMR.Close()
         Catch Ex As Exception
-
+            If MMR IsNot Nothing Then MMR.Close()
         End Try
     End Sub
 
