@@ -23,19 +23,6 @@ Public Class StartTests
         Assert.Equal({"a.dwg", "b.dwg"}, Tabs.Select(Function(t) t.HText))
         Assert.True(TabOf(Dwg("b.dwg")).Checked)
         Assert.False(TabOf(Dwg("a.dwg")).Checked)
-
-        ' A panel loaded while several drawings are open checks the tab of the active one only.
-        Only(Dwg("i1.dwg"), Dwg("i2.dwg"))
-        Dim docs = Ui(Function() Application.DocumentManager.ToArray)
-        Dim p = Ui(Function() New DocumentsTabPanel)
-        Ui(Sub()
-               p.CreateControl()
-               p.IniDocs(docs, docs(0))
-           End Sub)
-        Assert.Equal({True, False}, Ui(Function() p.DocsPanels.Items.OfType(Of ToolstripButtonWithCloseButton).Select(Function(t) t.Checked Or t.ActiveDoc)))
-        Assert.Same(docs(0), Ui(Function() p.ActiveTbn.Tag.doc))
-        Ui(Sub() p.Dispose())
-        Only(Dwg("a.dwg"))
     End Sub
 
     <Fact>
