@@ -290,6 +290,18 @@ Public Class MenuTests
         Choose(Function(p) p.SaveAll)
         Assert.True(Changed(m7))
         Assert.Equal("m7.dwg", TabOf(m7).Text)
+        ' A locked file fails the direct save: the tab keeps its "*" and QSAVE saves it once the lock is gone.
+        IO.File.WriteAllText(m7, "AC1015" & vbLf)
+        Change(m7)
+        Dim lock As New IO.FileStream(m7, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+        Assert.EndsWith("*", Ui(Function()
+                                    Com.TP.SaveAll.PerformClick()
+                                    lock.Dispose()
+                                    Return TabOf(m7).Text
+                                End Function))
+        Settle()
+        Assert.True(Changed(m7))
+        Assert.Equal("m7.dwg", TabOf(m7).Text)
 
         Only(Dwg("a.dwg"), m7, m8)
         Change(m8)
@@ -355,6 +367,26 @@ Public Class MenuTests
             Ui(Sub() p.Dispose())
         End Try
         Only(Dwg("a.dwg"))
+
+        ' Exactly one such drawing is offered as well.
+        crash = AppKey(True).OpenSubKey("CrashDeal", True)
+        Dim kept = crash.GetValueNames
+        crash.SetValue(c1, "Opened")
+        For Each n In kept
+            crash.DeleteValue(n)
+        Next
+        p = NextStart()
+        Try
+            Assert.Equal({"c1.dwg"}, listed())
+            Assert.True(Ui(Function() p.Crashdeal.Enabled))
+        Finally
+            crash = AppKey(True).OpenSubKey("CrashDeal", True)
+            For Each n In kept
+                crash.SetValue(n, "Opened")
+            Next
+            crash.DeleteValue(c1)
+            Ui(Sub() p.Dispose())
+        End Try
     End Sub
 
     <Fact>
