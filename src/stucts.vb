@@ -35,7 +35,8 @@ Public Structure NCCALCSIZE_PARAMS
     ''' </summary>
     <MarshalAs(UnmanagedType.ByValArray, SizeConst:=3)> _
     Public rgrc() As RECT
-    Public lppos As PWINDOWPOS
+    ' The native field is a pointer to a PWINDOWPOS structure.
+    Public lppos As IntPtr
 End Structure
 
 End Module

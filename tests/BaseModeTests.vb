@@ -1,5 +1,6 @@
 Imports Autodesk.AutoCAD
 Imports AutoCAD_DuoTab
+Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Job 20, base mode. A load with BASEST = 1 needs an AutoCAD of its own: a second stand-in is
@@ -9,13 +10,29 @@ Imports AutoCAD_DuoTab
 <Collection("AutoCAD")>
 Public Class BaseModeTests
 
-    ''' <summary>Where the strip is, whether it and the palette show, whether the drawing area was found, and the tabs (+ marks the checked one).</summary>
+    ''' <summary>Where the strip is, whether it and the palette show, whether the drawing area was found, the top of the client rectangle after WM_NCCALCSIZE, and the tabs (+ marks the checked one).</summary>
     <Runtime.CommandMethod("TABSNOW")>
     Public Shared Sub TabsNow()
         Host.WriteLine(String.Join(" ", "TABS", Com.TP.Parent.GetType.Name, Com.PureN.Parent Is Host.Window, Com.PureN.Visible, Com.DTP.Visible,
-                                   PureSpace.Common.acClientHwnd = Host.Window.Drawing.Handle,
+                                   PureSpace.Common.acClientHwnd = Host.Window.Drawing.Handle, NcCalcSize(),
                                    String.Join(",", Com.TP.DocsPanels.Items.OfType(Of ToolstripButtonWithCloseButton).Select(Function(t) t.HText & If(t.Checked, "+", "")))))
     End Sub
+
+    ''' <summary>WM_NCCALCSIZE with wParam 1, as Windows sends it, through the drawing area's window procedure: lParam holds three
+    ''' rectangles with top 100 and a WINDOWPOS pointer. Answers the first top, which the strip's band lowers, or what was thrown.</summary>
+    Private Shared Function NcCalcSize() As String
+        Dim block = Marshal.AllocHGlobal(56)
+        Try
+            For i = 0 To 11 : Marshal.WriteInt32(block, i * 4, 100) : Next
+            Marshal.WriteIntPtr(block, 48, IntPtr.Zero)
+            GetType(PureSpace.Common).GetMethod("ctCallWndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {IntPtr.Zero, &H83, New IntPtr(1), block})
+            Return CStr(Marshal.ReadInt32(block, 4))
+        Catch ex As Exception
+            Return ex.GetBaseException.GetType.Name
+        Finally
+            Marshal.FreeHGlobal(block)
+        End Try
+    End Function
 
     <Fact>
     Public Sub BaseMode_PutsTheStripInPureNiceAndItsTabsFollowTheDrawings()
@@ -49,7 +66,7 @@ Public Class BaseModeTests
             If Not acad.WaitForExit(60000) Then acad.Kill()
             said = reading.Result
         End Using
-        Dim tabs = Function(t As String) "命令: TABSNOW" & vbLf & "TABS PureNice True True False True " & t & vbLf
+        Dim tabs = Function(t As String) "命令: TABSNOW" & vbLf & "TABS PureNice True True False True 122 " & t & vbLf
         Assert.EndsWith(tabs("a.dwg+") & "命令: OPEN" & vbLf & tabs("a.dwg,b.dwg+") & "命令: CLOSE" & vbLf & tabs("a.dwg+") & "命令: QUIT" & vbLf, said)
     End Sub
 End Class

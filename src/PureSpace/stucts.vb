@@ -5,14 +5,16 @@ Namespace PureSpace
 <StructLayout(LayoutKind.Sequential)> _
 Friend Class stucts
     Friend Structure NCCALCSIZE_PARAMS
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=3)> _
         Public rgrc() As RECT
-        Public lppos As WINDOWPOS
+        ' The native field is a pointer to a WINDOWPOS.
+        Public lppos As IntPtr
 
         Public Sub Initialize()
             ' ReDim rgrc(2) gives three elements, indexes 0 to 2, matching the three rectangles in
             ' the native structure.
             ReDim rgrc(2)
-            lppos.Initialize()
+            lppos = IntPtr.Zero
         End Sub
     End Structure
 
