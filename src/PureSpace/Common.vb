@@ -9,15 +9,18 @@ Friend Class Common
     Public Declare Function GetClientRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As stucts.RECT) As Boolean
     Public Declare Function GetParent Lib "user32.dll" (ByVal hWnd As IntPtr) As IntPtr
     Public Declare Function GetWindowLong Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As IntPtr
+    ' The pointer-sized forms, which user32 exports only in a 64-bit process.
+    Public Declare Function GetWindowLongPtr Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As IntPtr
     Public Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As stucts.RECT) As Boolean
     Public Declare Function SendMessage Lib "user32.dll " (ByVal hwnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
     Public Declare Function SetParent Lib "user32.dll" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
     Public Declare Function SetWindowLong Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As CallProc) As Integer
+    Public Declare Function SetWindowLongPtr Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As CallProc) As IntPtr
     Public Declare Function SetWindowPos Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Boolean
     Public Delegate Function CallProc(ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
     ''' <summary>
     ''' The delegates live in shared fields so the garbage collector cannot reclaim them while
-    ''' Windows still calls through the pointers given to SetWindowLong.
+    ''' Windows still calls through the pointers given to SetWindowLongPtr or SetWindowLong.
     ''' </summary>
     Private Shared acCallWProc As CallProc
     Private Shared ctCallWProc As CallProc
@@ -76,14 +79,14 @@ Friend Class Common
 
     Public Shared Sub AddPureN()
 
-        acOldWPro = GetWindowLong(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4)    'gwlp_wndproc =-4
+        acOldWPro = If(IntPtr.Size = 8, GetWindowLongPtr(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4), GetWindowLong(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4))    'gwlp_wndproc =-4
 
         acCallWProc = New CallProc(AddressOf acCallWndProc)
-        SetWindowLong(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4, acCallWProc)
+        If IntPtr.Size = 8 Then SetWindowLongPtr(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4, acCallWProc) Else SetWindowLong(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, -4, acCallWProc)
 
-        ctOldWPro = GetWindowLong(acClientHwnd, -4)
+        ctOldWPro = If(IntPtr.Size = 8, GetWindowLongPtr(acClientHwnd, -4), GetWindowLong(acClientHwnd, -4))
         ctCallWProc = New CallProc(AddressOf ctCallWndProc)
-        SetWindowLong(acClientHwnd, -4, ctCallWProc)
+        If IntPtr.Size = 8 Then SetWindowLongPtr(acClientHwnd, -4, ctCallWProc) Else SetWindowLong(acClientHwnd, -4, ctCallWProc)
 
         ' &H23 is NOSIZE, NOMOVE and FRAMECHANGED, which forces a WM_NCCALCSIZE now; it must
         ' follow the client hook so the strip is reserved at once.

@@ -153,6 +153,8 @@ int SetClassLongA(int hwnd, int index, int value) { return 0; }
 /* Window procedures are not replaced here: the old one is 0 and CallWindowProc answers 0. */
 intptr_t GetWindowLong(intptr_t hwnd, int index) { return 0; }
 int SetWindowLong(intptr_t hwnd, int index, WndProc proc) { return 0; }
+intptr_t GetWindowLongPtr(intptr_t hwnd, int index) { return 0; }
+intptr_t SetWindowLongPtr(intptr_t hwnd, int index, WndProc proc) { return 0; }
 intptr_t CallWindowProc(WndProc prev, intptr_t hwnd, int msg, intptr_t w, intptr_t l) {
     return prev ? prev(hwnd, msg, w, l) : 0;
 }
