@@ -547,6 +547,7 @@ Module Com
 
                                     MyKeyboardProc = 1
                                 End If
+                                Gp.Dispose()
                         End Select
                 End Select
             ElseIf ((lParam > 0) And ((lParam And &H40000000) = &H40000000)) Then
@@ -561,6 +562,7 @@ Module Com
                         Gp.DrawImage(MsgBoxIcon(i), bTmp.Bounds.Location.X, bTmp.Bounds.Y, 16, 16)
 
                     Next
+                    Gp.Dispose()
                 End If
             Else
                 ' Here bit 31 is set, so a key was released. The badges and dot are drawn straight
@@ -587,12 +589,15 @@ Module Com
                         Gp.DrawImage(My.Resources.MMoff, 2, 1, 5, 5)
 
                     End If
+                    Gp.Dispose()
                 ElseIf Control.ModifierKeys <> Keys.Alt Then
                     TP.DocsPanels.Refresh()
                     TP.MenuBa.Refresh()
                 End If
 
             End If
+            ' A key the hook does not swallow goes on to the next hook.
+            If MyKeyboardProc = 0 Then MyKeyboardProc = CallNextHookEx(hnexthookproc, nCode, wParam, lParam)
         End If
     End Function
 
