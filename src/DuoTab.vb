@@ -32,6 +32,8 @@ Public Class DuoTab
             plu.SetValue("LOADCTRLS", 14, Microsoft.Win32.RegistryValueKind.DWord)
             plu.SetValue("LOADER", My.Application.Info.DirectoryPath & "\AutoCAD DuoTab.dll", Microsoft.Win32.RegistryValueKind.String)
             plu.SetValue("MANAGED", 1, Microsoft.Win32.RegistryValueKind.DWord)
+            plu.Close()
+            DEV.Close()
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -186,7 +188,9 @@ Public Class DuoTab
                         Next
                     Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     End Try
+                    plu.Close()
                 End If
+                REG.Close()
             End If
         End If
     End Sub
@@ -274,8 +278,9 @@ Public Class DuoTab
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function CheckLoad(ByVal s As String) As Boolean
-        Dim RE As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD DuoTab.dll", True)
-        RE = RE.CreateSubKey("ProFiles")
+        Dim APP As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD DuoTab.dll", True)
+        Dim RE As Microsoft.Win32.RegistryKey = APP.CreateSubKey("ProFiles")
+        APP.Close()
         Dim vns() As String = RE.GetValueNames
         For i As Int32 = 0 To vns.Length - 1
             vns(i) = CStr(RE.GetValue(vns(i)))
