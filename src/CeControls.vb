@@ -13,6 +13,7 @@ Public Class CeCheckButton
     Public Shared Event CheckedChanged(ByVal Sender As Object, ByVal e As EventArgs)
 
     Public Checked1 As Boolean = False
+    Private Shared ReadOnly Tint As New SolidBrush(Color.FromArgb(120, 250, 140, 180))
     Public Property Checked() As Boolean
         Get
             Return Checked1
@@ -40,30 +41,32 @@ Public Class CeCheckButton
                 Case CeButton.MouseState.MouseEnter
                     ' The skin is three slices: a 3 px left cap, a middle stretched to Width - 6,
                     ' and a right cap at Width - 3. For Width 80 the middle spans 3 to 77.
-                    G.DrawImage(My.Resources.CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
                 Case CeButton.MouseState.MouseDown
-                    G.DrawImage(My.Resources.CCBl1, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm1, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr1, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl1, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm1, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr1, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
                 Case CeButton.MouseState.None
-                    G.DrawImage(My.Resources.CCBl0, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl0, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
             End Select
             ' The tint goes over the skin but under the text. Alpha 120 of 255 is about 47%
             ' opacity. With a 2 px inset, an 80x24 button gets a 76x20 tint at (2,2).
-            If Checked1 Then G.FillRectangle(New SolidBrush(Color.FromArgb(120, 250, 140, 180)), 2, 2, Me.Width - 4, Me.Height - 4)
+            If Checked1 Then G.FillRectangle(Tint, 2, 2, Me.Width - 4, Me.Height - 4)
             ' Centring uses the cached TxtS. For Width 80 and text 40 wide, x = 20.
-            G.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            Using B As New SolidBrush(Me.ForeColor)
+                G.DrawString(Me.Text, Me.Font, B, (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            End Using
         Else
             ' The disabled skin uses 2 px caps, so its middle is Width - 4 wide.
-            G.DrawImage(My.Resources.L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
-            G.DrawImage(My.Resources.M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
-            G.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
-            If Checked1 Then G.FillRectangle(New SolidBrush(Color.FromArgb(120, 250, 140, 180)), 2, 2, Me.Width - 4, Me.Height - 4)
-            G.DrawString(Me.Text, Me.Font, New SolidBrush(Color.Gray), (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            G.DrawImage(L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
+            G.DrawImage(M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
+            G.DrawImage(R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
+            If Checked1 Then G.FillRectangle(Tint, 2, 2, Me.Width - 4, Me.Height - 4)
+            G.DrawString(Me.Text, Me.Font, Brushes.Gray, (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
         End If
 
         ' The image is drawn last, over the text, and centred with integer division.
@@ -144,7 +147,9 @@ Public Class CeCheckBox
             End If
         End If
 
-        G.DrawString(Me.Text, Me.Font, New SolidBrush(IIf(Me.Enabled, Me.ForeColor, Color.Gray)), 17, 0)
+        Using B As New SolidBrush(IIf(Me.Enabled, Me.ForeColor, Color.Gray))
+            G.DrawString(Me.Text, Me.Font, B, 17, 0)
+        End Using
     End Sub
     Protected Overloads Overrides Sub OnMouseEnter(ByVal eventargs As EventArgs)
         ' The state is set before the base call so anything the base call triggers sees HOVER.
@@ -189,6 +194,14 @@ Public Class CeButton
     ''' </summary>
     Friend TxtS As Size
     Friend CurMS As MouseState = MouseState.None
+    ''' <summary>
+    ''' Each read of My.Resources makes a new bitmap, so the skins are read once and shared by
+    ''' every button.
+    ''' </summary>
+    Friend Shared ReadOnly CCBl As Bitmap = My.Resources.CCBl, CCBm As Bitmap = My.Resources.CCBm, CCBr As Bitmap = My.Resources.CCBr
+    Friend Shared ReadOnly CCBl1 As Bitmap = My.Resources.CCBl1, CCBm1 As Bitmap = My.Resources.CCBm1, CCBr1 As Bitmap = My.Resources.CCBr1
+    Friend Shared ReadOnly CCBl0 As Bitmap = My.Resources.CCBl0, CCBm0 As Bitmap = My.Resources.CCBm0, CCBr0 As Bitmap = My.Resources.CCBr0
+    Friend Shared ReadOnly L2 As Bitmap = My.Resources.L2, M2 As Bitmap = My.Resources.M2, R2 As Bitmap = My.Resources.R2
 
     Protected Overrides Sub OnPaint(ByVal pevent As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(pevent)
@@ -198,24 +211,26 @@ Public Class CeButton
         If Me.Enabled Then
             Select Case Me.CurMS
                 Case MouseState.MouseEnter
-                    G.DrawImage(My.Resources.CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
                 Case MouseState.MouseDown
-                    G.DrawImage(My.Resources.CCBl1, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm1, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr1, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl1, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm1, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr1, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
                 Case MouseState.None
-                    G.DrawImage(My.Resources.CCBl0, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
-                    G.DrawImage(My.Resources.CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
-                    G.DrawImage(My.Resources.CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBl0, Me.ClientRectangle.X, Me.ClientRectangle.Y, 3, Me.Height)
+                    G.DrawImage(CCBm0, Me.ClientRectangle.X + 3, Me.ClientRectangle.Y, Me.Width - 6, Me.Height)
+                    G.DrawImage(CCBr0, Me.ClientRectangle.X + Me.Width - 3, Me.ClientRectangle.Y, 3, Me.Height)
             End Select
-            G.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            Using B As New SolidBrush(Me.ForeColor)
+                G.DrawString(Me.Text, Me.Font, B, (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            End Using
         Else
-            G.DrawImage(My.Resources.L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
-            G.DrawImage(My.Resources.M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
-            G.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
-            G.DrawString(Me.Text, Me.Font, New SolidBrush(Color.Gray), (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
+            G.DrawImage(L2, Me.ClientRectangle.X, Me.ClientRectangle.Y, 2, Me.Height)
+            G.DrawImage(M2, Me.ClientRectangle.X + 2, Me.ClientRectangle.Y, Me.Width - 4, Me.Height)
+            G.DrawImage(R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
+            G.DrawString(Me.Text, Me.Font, Brushes.Gray, (Me.Width - TxtS.Width) / 2, (Me.Height - TxtS.Height) / 2)
         End If
 
         If Not Me.Image Is Nothing Then
@@ -248,7 +263,9 @@ Public Class CeButton
     Private Sub CeButton_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.TextChanged
         ' MeasureString returns a SizeF. ToSize truncates it, so centring can be off by up to a
         ' pixel.
-        TxtS = Me.CreateGraphics.MeasureString(Me.Text, Me.Font).ToSize
+        Using G As Graphics = Me.CreateGraphics
+            TxtS = G.MeasureString(Me.Text, Me.Font).ToSize
+        End Using
     End Sub
 #End Region
 
