@@ -189,8 +189,8 @@ Public Class CeButton
         None = 2
     End Enum
     ''' <summary>
-    ''' TxtS is set only on TextChanged and stays 0x0 until then, so text is drawn from the centre
-    ''' point.
+    ''' TxtS is set only on TextChanged and FontChanged and stays 0x0 until then, so text is
+    ''' drawn from the centre point.
     ''' </summary>
     Friend TxtS As Size
     Friend CurMS As MouseState = MouseState.None
@@ -260,7 +260,7 @@ Public Class CeButton
         CurMS = MouseState.MouseEnter
         Me.Refresh()
     End Sub
-    Private Sub CeButton_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.TextChanged
+    Private Sub CeButton_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.TextChanged, Me.FontChanged
         ' MeasureString returns a SizeF. ToSize truncates it, so centring can be off by up to a
         ' pixel.
         Using G As Graphics = Me.CreateGraphics
