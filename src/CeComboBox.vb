@@ -53,7 +53,7 @@ Public Class CeComboBox
                     Try
                         ' A failure while drawing the text is swallowed, so the skin still shows
                         ' without a caption.
-                        g2.DrawString(Me.SelectedItem, Me.Font, Brushes.Black, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
+                        g2.DrawString(Me.GetItemText(Me.SelectedItem), Me.Font, Brushes.Black, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
                     Catch ex As Exception
                     End Try
                 Else
@@ -63,10 +63,11 @@ Public Class CeComboBox
                     g2.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
                     g2.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3)
                     Try
-                        g2.DrawString(Me.SelectedItem, Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
+                        g2.DrawString(Me.GetItemText(Me.SelectedItem), Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
                     Catch ex As Exception
                     End Try
                 End If
+                g2.Dispose()
                 ' Leaves before the shared text step below, which would draw over the edit area a
                 ' second time.
                 Exit Sub
@@ -78,7 +79,7 @@ Public Class CeComboBox
         ' e.Index is -1 when there is no item to draw. Items(-1) throws, and the row is left
         ' without text.
         Try
-            g.DrawString(Me.Items(e.Index), Me.Font, Brushes.Black, e.Bounds.X + 10, e.Bounds.Y + 1)
+            g.DrawString(Me.GetItemText(Me.Items(e.Index)), Me.Font, Brushes.Black, e.Bounds.X + 10, e.Bounds.Y + 1)
         Catch ex As Exception
         End Try
 
@@ -114,7 +115,7 @@ Public Class CeComboBox
                 g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3) ' Ajouter la flèche baissée
             End If
             Try
-                g.DrawString(Me.SelectedItem, Me.Font, Brushes.Black, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
+                g.DrawString(Me.GetItemText(Me.SelectedItem), Me.Font, Brushes.Black, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
             Catch ex As Exception
             End Try
         Else
@@ -123,7 +124,7 @@ Public Class CeComboBox
             g.DrawImage(My.Resources.R2, Me.ClientRectangle.X + Me.Width - 2, Me.ClientRectangle.Y, 2, Me.Height)
             g.DrawImage(My.Resources.ArrowD, Me.ClientRectangle.X + Me.Width - 10, (Me.Height - 3) \ 2, 5, 3)
             Try
-                g.DrawString(Me.SelectedItem, Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
+                g.DrawString(Me.GetItemText(Me.SelectedItem), Me.Font, Brushes.Gray, Me.ClientRectangle.X + 10, Me.ClientRectangle.Y + 3)
             Catch ex As Exception
             End Try
         End If
@@ -142,10 +143,12 @@ Public Class CeComboBox
 
     Private Sub CeComboBox_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
         CurMS = CeComboBox.MouseState.MouseEnter
+        Me.Invalidate()
     End Sub
 
     Private Sub CeComboBox_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
         CurMS = CeComboBox.MouseState.None
+        Me.Invalidate()
     End Sub
 
     Private Sub CeComboBox_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
