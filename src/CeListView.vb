@@ -1,6 +1,7 @@
 Imports System.Windows.Forms
 Imports System.Drawing
 Public Class CeListView : Inherits ListView
+    Private Shared ReadOnly HeadBrush As New SolidBrush(Color.FromArgb(21, 66, 139))
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawListViewItemEventArgs)
         MyBase.OnDrawItem(e)
         Dim g As Graphics = e.Graphics
@@ -19,7 +20,7 @@ Public Class CeListView : Inherits ListView
         MyBase.OnDrawColumnHeader(e)
         ' The background stops 1 pixel short so the orange divider at Right-1 stays visible.
         e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X, e.Bounds.Y, e.Bounds.Width - 1, e.Bounds.Height)
-        e.Graphics.DrawLine(New Pen(Color.Orange, 1), e.Bounds.Right - 1, e.Bounds.Top, e.Bounds.Right - 1, e.Bounds.Bottom)
+        e.Graphics.DrawLine(Pens.Orange, e.Bounds.Right - 1, e.Bounds.Top, e.Bounds.Right - 1, e.Bounds.Bottom)
 
         ' For a header 120 wide with text 50 wide, right-aligned text starts at X+66.
         Dim textSize As SizeF = e.Graphics.MeasureString(e.Header.Text, Me.Font, 300)
@@ -29,7 +30,7 @@ Public Class CeListView : Inherits ListView
             e.Graphics.DrawString( _
                     e.Header.Text, _
                     Me.Font, _
-                    New SolidBrush(Color.FromArgb(21, 66, 139)), _
+                    HeadBrush, _
                     e.Bounds.X + 4, _
                     e.Bounds.Y + 2)
         ElseIf e.Header.TextAlign = HorizontalAlignment.Right Then
@@ -37,8 +38,16 @@ Public Class CeListView : Inherits ListView
             e.Graphics.DrawString( _
                     e.Header.Text, _
                     Me.Font, _
-                    New SolidBrush(Color.FromArgb(21, 66, 139)), _
+                    HeadBrush, _
                     e.Bounds.X + e.Bounds.Width - 4 - textSize.Width, _
+                    e.Bounds.Y + 2)
+        ElseIf e.Header.TextAlign = HorizontalAlignment.Center Then
+            ' Center the text
+            e.Graphics.DrawString( _
+                    e.Header.Text, _
+                    Me.Font, _
+                    HeadBrush, _
+                    e.Bounds.X + (e.Bounds.Width - textSize.Width) / 2, _
                     e.Bounds.Y + 2)
         End If
     End Sub
@@ -53,9 +62,9 @@ Public Class CeListView : Inherits ListView
                 Case 0
                     e.Graphics.DrawImage(My.Resources.CCBl0, e.Bounds.X, e.Bounds.Y + 1, 3, e.Bounds.Height - 2)
                     e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X + 3, e.Bounds.Y + 1, e.Bounds.Width - 3, e.Bounds.Height - 2)
-                Case 1, 2
+                Case Is < Me.Columns.Count - 1
                     e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X, e.Bounds.Y + 1, e.Bounds.Width, e.Bounds.Height - 2)
-                Case 3
+                Case Else
                     e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X, e.Bounds.Y + 1, e.Bounds.Width - 3, e.Bounds.Height - 2)
                     e.Graphics.DrawImage(My.Resources.CCBr0, e.Bounds.X + e.Bounds.Width - 3, e.Bounds.Y + 1, 3, e.Bounds.Height - 2)
             End Select
