@@ -19,7 +19,7 @@ Public Class CeTabControl
 
         ' The whole client area is filled first, because with UserPaint the control paints its own
         ' background.
-        g.FillRectangle(New SolidBrush(Color.FromKnownColor(KnownColor.Control)), TabRect)
+        g.FillRectangle(SystemBrushes.Control, TabRect)
         Dim TotalTabs As Integer = Me.TabPages.Count - 1
 
         For i As Integer = 0 To TotalTabs

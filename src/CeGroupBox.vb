@@ -34,8 +34,10 @@ Public Class CeGroupBox
         lineP(5) = CType(New Point(6 + textL.Width, T), PointF)
 
         If Me.Enabled Then
-            gr.DrawLines(New Pen(New SolidBrush(CCs)), lineP)
-            gr.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), 6, 0)
+            Using P As New Pen(CCs), B As New SolidBrush(Me.ForeColor)
+                gr.DrawLines(P, lineP)
+                gr.DrawString(Me.Text, Me.Font, B, 6, 0)
+            End Using
         Else
             gr.DrawLines(Pens.Gray, lineP)
             gr.DrawString(Me.Text, Me.Font, Brushes.Gray, 6, 0)
@@ -60,7 +62,9 @@ Public Class CeGroupBox
     ''' line sits at y 0.
     ''' </summary>
     Private Sub CeGroupBox_TextChanged(sender As Object, e As EventArgs) Handles Me.TextChanged
-        textL = Me.CreateGraphics.MeasureString(Me.Text, Me.Font).ToSize
+        Using G As Graphics = Me.CreateGraphics
+            textL = G.MeasureString(Me.Text, Me.Font).ToSize
+        End Using
         ' A caption 14px high gives T = 7 + 1 = 8.
         T = CType(CInt(textL.Height / 2) + 1, Int16)
     End Sub

@@ -63,6 +63,7 @@ Public Class CeListBox
             g2.DrawImage(My.Resources.CCBr0, area.X + area.Width - 3, area.Y + 1, 3, area.Height - 2)
         End If
         g2.DrawString(obj, Font, Brushes.Black, area.Left + 1, area.Top + 1)
+        g2.Dispose()
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
