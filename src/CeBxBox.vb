@@ -14,6 +14,9 @@ End Enum
 
     Dim InClearAct As Boolean = False
 Dim MS As MouseState = MouseState.MouseNone
+    ' Each read of My.Resources makes a new bitmap, so the pen and icons are made once for all labels.
+    Private Shared ReadOnly LinePen As New Pen(Color.FromArgb(139, 139, 139))
+    Private Shared ReadOnly ClearNone As Bitmap = My.Resources.Resources.ClearNone, ClearOn As Bitmap = My.Resources.Resources.ClearOn, ClearDown As Bitmap = My.Resources.Resources.ClearDown
     Friend Property ClipData As Autodesk.AutoCAD.DatabaseServices.ObjectId()
 
 Sub New()
@@ -88,24 +91,24 @@ End Sub
 
         With e.Graphics
 
-	.DrawLine(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, Height - 1, Width - 2, Height - 1)
+	.DrawLine(LinePen, 0, Height - 1, Width - 2, Height - 1)
 	
             ' The bottom line is always drawn. The border and icon appear only while hovered or
             ' pressed, and ClearDown only while pressed on the icon.
             Select Case MS
                 Case MouseState.MouseEnter
-                    .DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, 0, Width - 1, Height - 1)
+                    .DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
                     If InClearAct = False Then
-                        .DrawImage(My.Resources.Resources.ClearNone, Width - 18, 0, 18, 18)
+                        .DrawImage(ClearNone, Width - 18, 0, 18, 18)
                     Else
-                        .DrawImage(My.Resources.Resources.ClearOn, Width - 18, 0, 18, 18)
+                        .DrawImage(ClearOn, Width - 18, 0, 18, 18)
                     End If
                 Case MouseState.MouseDown
-                    .DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))), 0, 0, Width - 1, Height - 1)
+                    .DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
                     If InClearAct = False Then
-                        .DrawImage(My.Resources.Resources.ClearNone, Width - 18, 0, 18, 18)
+                        .DrawImage(ClearNone, Width - 18, 0, 18, 18)
                     Else
-                        .DrawImage(My.Resources.Resources.ClearDown, Width - 18, 0, 18, 18)
+                        .DrawImage(ClearDown, Width - 18, 0, 18, 18)
                     End If
             End Select
         End With
@@ -171,9 +174,11 @@ Public Class TitleLabel
 	Dim G As Graphics = pevent.Graphics
 	
 	' Only a 20 pixel strip at the top gets the tiled background, inside the 1 pixel border.
-	G.FillRectangle(New TextureBrush(My.Resources.Resources.bk, Drawing2D.WrapMode.TileFlipX), 1, 1, Width - 2, 20)
+	Using bk As Bitmap = My.Resources.Resources.bk, TB As New TextureBrush(bk, Drawing2D.WrapMode.TileFlipX), P As New Pen(Color.FromArgb(139, 139, 139))
+	G.FillRectangle(TB, 1, 1, Width - 2, 20)
 	
-	G.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(139, 139, 139))),0, 0, Width-1, Height-1)
+	G.DrawRectangle(P,0, 0, Width-1, Height-1)
+	End Using
 	End Sub
 	Protected Overrides Sub OnPaint(E As PaintEventArgs)
 	Dim G As Graphics = E.Graphics
@@ -371,6 +376,7 @@ Public Class TitleLabel
                 ' or a ';' later in the line, do not count. The whole line turns green and no
                 ' other colouring is done.
                 If tempstr.Substring(tempFCI, tempLong).StartsWith(";") Then
+                    .BeginUpdate()
                     .Select(tempFCI, tempLong)
                     .SelectionColor = Color.FromArgb(0, 128, 0)
                     .SelectionFont = Me.Font
