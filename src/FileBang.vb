@@ -226,7 +226,7 @@ Public Class FileBang
 
     Private Sub FileBang_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
         ' Commits the slot where the drag ended and clears the gesture flags; a release over a
-        ' button leaves them set.
+        ' button leaves them set. The press ends wherever the button is released.
         If Not InFind AndAlso Not IsDel Then
             Dim Index2 As Integer = index
             Dim A As Integer = Me.Location.Y \ Me.Height
@@ -237,8 +237,8 @@ Public Class FileBang
             Me.Index1 = Index2
             IsMoving = False
             IsDelete = False
-            Ms = MouseState.MouseIn
         End If
+        Ms = MouseState.MouseIn
         ' Deleting is checked outside the zone test, so a swipe past 120 px removes the tile
         ' wherever it is released.
         If Deleting Then

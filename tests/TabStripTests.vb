@@ -327,6 +327,13 @@ Public Class TabStripTests
         Mouse(t(0), "OnMouseUp", Mb.Left, 50, 10)
         Assert.Equal({2, 0, 1, 3}, t.Select(Function(f) f.index))
         Assert.True(WaitFor(Function() t(1).Top = 0 AndAlso t(2).Top = 25))
+        ' A press released on the find button ends there: moving on over the body drags nothing.
+        Mouse(t(3), "OnMouseMove", Mb.None, 230, 10)
+        Mouse(t(3), "OnMouseDown", Mb.Left, 230, 10)
+        Mouse(t(3), "OnMouseUp", Mb.Left, 230, 10)
+        Mouse(t(3), "OnMouseMove", Mb.None, 215, 10)
+        Mouse(t(3), "OnMouseMove", Mb.None, 215, -40)
+        Assert.Equal({75, 3}, Ui(Function() {t(3).Top, t(3).index}))
 
         Mouse(t(3), "OnMouseDown", Mb.Left, 50, 10)
         Mouse(t(3), "OnMouseMove", Mb.Left, 75, 10)
