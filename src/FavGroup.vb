@@ -18,7 +18,9 @@ Public Class FavGroup
         p(4) = New Point(Me.Width - 1, 8)
         p(5) = New Point(Me.Width - 1, Me.Height - 1)
         p(6) = New Point(0, Me.Height - 1)
-        g.DrawPolygon(New Pen(New SolidBrush(Color.Black)), p)
+        Using B As New SolidBrush(Color.Black), P1 As New Pen(B)
+            g.DrawPolygon(P1, p)
+        End Using
     End Sub
     Public Sub New()
         ' 此调用是设计器所必需的。
@@ -131,6 +133,8 @@ Public Class FavGroup
     End Sub
 
     Private Sub Panel1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel1.Paint
-        e.Graphics.DrawString("向右拖动移除文件", Me.Font, New SolidBrush(Color.FromArgb(50, 0, 0, 0)), 160, 460)
+        Using B As New SolidBrush(Color.FromArgb(50, 0, 0, 0))
+            e.Graphics.DrawString("向右拖动移除文件", Me.Font, B, 160, 460)
+        End Using
     End Sub
 End Class

@@ -258,7 +258,9 @@ Public Class FileBang
                 ' The title is drawn after the middle piece and before the left and right pieces,
                 ' so text scrolled past either end is covered.
                 G.DrawImage(ML, LL.Width, 0, Me.Width - LL.Width - 42, Me.Height)
-                G.DrawString(Title, Mfont, New SolidBrush(IIf(TP.IsWhite, Color.White, Color.Black)), New PointF(Me.TextPosX, 1))
+                Using B As New SolidBrush(IIf(TP.IsWhite, Color.White, Color.Black))
+                    G.DrawString(Title, Mfont, B, New PointF(Me.TextPosX, 1))
+                End Using
                 G.DrawImage(LL, 0, 0, LL.Width, Me.Height)
                 G.DrawImage(ML, Me.Width - 42, 0, 42 - RL.Width, Me.Height)
                 G.DrawImage(RL, Me.Width - RL.Width, 0, RL.Width, Me.Height)
@@ -281,14 +283,20 @@ Public Class FileBang
                 G.DrawImage(My.Resources.Fav_rem0, Me.Width - 20, 4, 16, 16)
 
                 If IsDelete Then
-                    G.FillRectangle(New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(Me.Width - 1, Me.Height - 1),
-                                                                      Color.FromArgb(Alpha, 255, 0, 0), Color.FromArgb(0, 255, 0, 0)), 0, 0, Me.Width - 1, Me.Height - 1)
+                    Using B As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(Me.Width - 1, Me.Height - 1),
+                                                                      Color.FromArgb(Alpha, 255, 0, 0), Color.FromArgb(0, 255, 0, 0))
+                        G.FillRectangle(B, 0, 0, Me.Width - 1, Me.Height - 1)
+                    End Using
                 End If
             Case Else
-                G.DrawString(Title, Mfont, New SolidBrush(IIf(TP.IsWhite, Color.White, Color.Black)), New PointF(Me.TextPosX, 1))
+                Using B As New SolidBrush(IIf(TP.IsWhite, Color.White, Color.Black))
+                    G.DrawString(Title, Mfont, B, New PointF(Me.TextPosX, 1))
+                End Using
                 ' Without hover, the rightmost 5 px are painted in the parent's colour, which cuts
                 ' off long titles there.
-                G.FillRectangle(New SolidBrush(Me.Parent.BackColor), Me.Width - 5, 0, 5, Me.Height)
+                Using B As New SolidBrush(Me.Parent.BackColor)
+                    G.FillRectangle(B, Me.Width - 5, 0, 5, Me.Height)
+                End Using
 
         End Select
     End Sub
@@ -333,7 +341,9 @@ Public Class FileBang
             FileName1 = value
             Title = FileIO.FileSystem.GetName(FileName)
             ' Measured with Mfont, the font Paint uses, so the fit test matches the drawn width.
-            Me.Length = Me.CreateGraphics.MeasureString(Title, Mfont).Width
+            Using G As Graphics = Me.CreateGraphics
+                Me.Length = G.MeasureString(Title, Mfont).Width
+            End Using
         End Set
     End Property
 
