@@ -2,6 +2,7 @@ Imports System.Drawing.Drawing2D
 Imports Autodesk.AutoCAD.DatabaseServices
 Public Class FavGroup
     Private OrigenCount As Integer
+    Private Rest As String()
     Private Const CS_DROPSHADOW = &H20000
     Private Const GCL_STYLE = (-26)
     Public Declare Function GetClassLong Lib "user32" Alias "GetClassLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer) As Integer
@@ -68,6 +69,10 @@ Public Class FavGroup
                 count = count + 1
             End If
         Next
+        For Each F In Rest
+            reg.SetValue("Stick" & Format(count, "000"), F)
+            count = count + 1
+        Next
         reg.Close()
         ' Deactivating saves the order and then disposes the form.
         Me.Dispose()
@@ -94,6 +99,8 @@ Public Class FavGroup
             FB.Visible = True
             Me.Panel1.Controls.Add(FB)
         Next
+        ' The values past those loaded are kept, to be saved again after the tiles.
+        Rest = keys.Skip(Panel1.Controls.Count).Select(Function(k) CStr(reg.GetValue(k))).ToArray
         reg.Close()
         ' The loaded count fixes the size of the save array used on deactivate.
         OrigenCount = Panel1.Controls.Count

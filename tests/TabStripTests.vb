@@ -347,6 +347,16 @@ Public Class TabStripTests
 
         Raise(Ui(Function() Com.WGS), "OnDeactivate")
         Assert.Equal({files(2), files(0)}, Saved)
+
+        ' Twenty favourites load; those past them are saved again after the tiles, not lost.
+        Dim many = Enumerable.Range(0, 22).Select(Function(i) "f" & i & ".dwg").ToArray
+        For i = 0 To 21
+            Sticks.SetValue("Stick" & i.ToString("000"), many(i))
+        Next
+        Ui(Sub() Com.TP.WorkGroup.PerformClick())
+        Assert.Equal(20, Tiles.Count)
+        Raise(Ui(Function() Com.WGS), "OnDeactivate")
+        Assert.Equal(many, Saved)
         Sticks(True)
     End Sub
 
