@@ -2,6 +2,7 @@ Imports System.Drawing.Drawing2D
 Imports Autodesk.AutoCAD.DatabaseServices
 Public Class FavGroup
     Private OrigenCount As Integer
+    Private Rest As String()
     Private Const CS_DROPSHADOW = &H20000
     Private Const GCL_STYLE = (-26)
     Public Declare Function GetClassLong Lib "user32" Alias "GetClassLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer) As Integer
@@ -18,7 +19,9 @@ Public Class FavGroup
         p(4) = New Point(Me.Width - 1, 8)
         p(5) = New Point(Me.Width - 1, Me.Height - 1)
         p(6) = New Point(0, Me.Height - 1)
-        g.DrawPolygon(New Pen(New SolidBrush(Color.Black)), p)
+        Using B As New SolidBrush(Color.Black), P1 As New Pen(B)
+            g.DrawPolygon(P1, p)
+        End Using
     End Sub
     Public Sub New()
         ' 此调用是设计器所必需的。
@@ -66,6 +69,10 @@ Public Class FavGroup
                 count = count + 1
             End If
         Next
+        For Each F In Rest
+            reg.SetValue("Stick" & Format(count, "000"), F)
+            count = count + 1
+        Next
         reg.Close()
         ' Deactivating saves the order and then disposes the form.
         Me.Dispose()
@@ -92,6 +99,8 @@ Public Class FavGroup
             FB.Visible = True
             Me.Panel1.Controls.Add(FB)
         Next
+        ' The values past those loaded are kept, to be saved again after the tiles.
+        Rest = keys.Skip(Panel1.Controls.Count).Select(Function(k) CStr(reg.GetValue(k))).ToArray
         reg.Close()
         ' The loaded count fixes the size of the save array used on deactivate.
         OrigenCount = Panel1.Controls.Count
@@ -131,6 +140,8 @@ Public Class FavGroup
     End Sub
 
     Private Sub Panel1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel1.Paint
-        e.Graphics.DrawString("向右拖动移除文件", Me.Font, New SolidBrush(Color.FromArgb(50, 0, 0, 0)), 160, 460)
+        Using B As New SolidBrush(Color.FromArgb(50, 0, 0, 0))
+            e.Graphics.DrawString("向右拖动移除文件", Me.Font, B, 160, 460)
+        End Using
     End Sub
 End Class

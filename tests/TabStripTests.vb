@@ -327,6 +327,13 @@ Public Class TabStripTests
         Mouse(t(0), "OnMouseUp", Mb.Left, 50, 10)
         Assert.Equal({2, 0, 1, 3}, t.Select(Function(f) f.index))
         Assert.True(WaitFor(Function() t(1).Top = 0 AndAlso t(2).Top = 25))
+        ' A press released on the find button ends there: moving on over the body drags nothing.
+        Mouse(t(3), "OnMouseMove", Mb.None, 230, 10)
+        Mouse(t(3), "OnMouseDown", Mb.Left, 230, 10)
+        Mouse(t(3), "OnMouseUp", Mb.Left, 230, 10)
+        Mouse(t(3), "OnMouseMove", Mb.None, 215, 10)
+        Mouse(t(3), "OnMouseMove", Mb.None, 215, -40)
+        Assert.Equal({75, 3}, Ui(Function() {t(3).Top, t(3).index}))
 
         Mouse(t(3), "OnMouseDown", Mb.Left, 50, 10)
         Mouse(t(3), "OnMouseMove", Mb.Left, 75, 10)
@@ -340,6 +347,16 @@ Public Class TabStripTests
 
         Raise(Ui(Function() Com.WGS), "OnDeactivate")
         Assert.Equal({files(2), files(0)}, Saved)
+
+        ' Twenty favourites load; those past them are saved again after the tiles, not lost.
+        Dim many = Enumerable.Range(0, 22).Select(Function(i) "f" & i & ".dwg").ToArray
+        For i = 0 To 21
+            Sticks.SetValue("Stick" & i.ToString("000"), many(i))
+        Next
+        Ui(Sub() Com.TP.WorkGroup.PerformClick())
+        Assert.Equal(20, Tiles.Count)
+        Raise(Ui(Function() Com.WGS), "OnDeactivate")
+        Assert.Equal(many, Saved)
         Sticks(True)
     End Sub
 
