@@ -62,6 +62,8 @@ Public Class CeListView : Inherits ListView
                 Case 0
                     e.Graphics.DrawImage(My.Resources.CCBl0, e.Bounds.X, e.Bounds.Y + 1, 3, e.Bounds.Height - 2)
                     e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X + 3, e.Bounds.Y + 1, e.Bounds.Width - 3, e.Bounds.Height - 2)
+                    ' The only column is also the last one, so it gets the right cap as well.
+                    If Me.Columns.Count = 1 Then e.Graphics.DrawImage(My.Resources.CCBr0, e.Bounds.X + e.Bounds.Width - 3, e.Bounds.Y + 1, 3, e.Bounds.Height - 2)
                 Case Is < Me.Columns.Count - 1
                     e.Graphics.DrawImage(My.Resources.CCBm0, e.Bounds.X, e.Bounds.Y + 1, e.Bounds.Width, e.Bounds.Height - 2)
                 Case Else

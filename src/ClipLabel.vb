@@ -130,6 +130,14 @@ Public Class ClipLabel
         End If
     End Sub
 
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Image0 IsNot Nothing Then Image0.Dispose()
+            If MySnapShot IsNot Nothing Then MySnapShot.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
         Dim G As Graphics = e.Graphics
@@ -358,7 +366,8 @@ Public Class ClipLabel
                     Clipboard.SetDataObject(ClipData)
 
                 Case ClipBoardContent.ClipStyle.Image
-                    Clipboard.SetDataObject(Image0)
+                    ' A copy goes on the clipboard, which keeps it after this item and its Image0 are disposed.
+                    Clipboard.SetDataObject(New Bitmap(Image0))
 
                 Case ClipBoardContent.ClipStyle.Text
                     ' For text items, the button's own Text is what goes back onto the
