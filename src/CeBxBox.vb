@@ -14,9 +14,10 @@ End Enum
 
     Dim InClearAct As Boolean = False
 Dim MS As MouseState = MouseState.MouseNone
-    ' Each read of My.Resources makes a new bitmap, so the pen and icons are made once for all labels.
-    Private Shared ReadOnly LinePen As New Pen(Color.FromArgb(139, 139, 139))
-    Private Shared ReadOnly ClearNone As Bitmap = My.Resources.Resources.ClearNone, ClearOn As Bitmap = My.Resources.Resources.ClearOn, ClearDown As Bitmap = My.Resources.Resources.ClearDown
+    ' Each read of My.Resources makes a new bitmap, so the pen and icons are made once for all labels
+    ' (ClipLabel draws with them too).
+    Friend Shared ReadOnly LinePen As New Pen(Color.FromArgb(139, 139, 139))
+    Friend Shared ReadOnly ClearNone As Bitmap = My.Resources.Resources.ClearNone, ClearOn As Bitmap = My.Resources.Resources.ClearOn, ClearDown As Bitmap = My.Resources.Resources.ClearDown
     Friend Property ClipData As Autodesk.AutoCAD.DatabaseServices.ObjectId()
 
 Sub New()

@@ -150,33 +150,23 @@ Public Class ClipLabel
         Catch ex As Exception
 
         End Try
-        Dim LinePen As New Pen(Color.FromArgb(139, 139, 139))
-        G.DrawLine(LinePen, 0, Height - 1, Width - 2, Height - 1)
+        G.DrawLine(SlecetionLabel.LinePen, 0, Height - 1, Width - 2, Height - 1)
         Select Case MS
             Case MouseState.MouseEnter
-                G.DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
+                G.DrawRectangle(SlecetionLabel.LinePen, 0, 0, Width - 1, Height - 1)
                 If Not InClearAct Then
-                    Using ClearImg As Bitmap = My.Resources.ClearNone
-                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
-                    End Using
+                    G.DrawImage(SlecetionLabel.ClearNone, Width - 18, 0, 18, 18)
                 Else
-                    Using ClearImg As Bitmap = My.Resources.ClearOn
-                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
-                    End Using
+                    G.DrawImage(SlecetionLabel.ClearOn, Width - 18, 0, 18, 18)
                 End If
             Case MouseState.MouseDown
-                G.DrawRectangle(LinePen, 0, 0, Width - 1, Height - 1)
+                G.DrawRectangle(SlecetionLabel.LinePen, 0, 0, Width - 1, Height - 1)
                 If Not InClearAct Then
-                    Using ClearImg As Bitmap = My.Resources.ClearNone
-                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
-                    End Using
+                    G.DrawImage(SlecetionLabel.ClearNone, Width - 18, 0, 18, 18)
                 Else
-                    Using ClearImg As Bitmap = My.Resources.ClearDown
-                        G.DrawImage(ClearImg, Width - 18, 0, 18, 18)
-                    End Using
+                    G.DrawImage(SlecetionLabel.ClearDown, Width - 18, 0, 18, 18)
                 End If
         End Select
-        LinePen.Dispose()
     End Sub
     Private ImgW As Integer
     Private ImgH As Integer
