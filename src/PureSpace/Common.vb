@@ -6,12 +6,12 @@ Namespace PureSpace
 Friend Class Common
     Public Declare Function CallWindowProc Lib "user32.dll" (ByVal lpPrevWndFunc As IntPtr, ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
     Public Declare Function ClientToScreen Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpPoint As Point) As Boolean
-    Public Declare Function GetClientRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As stucts.RECT) As Boolean
+    Public Declare Function GetClientRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As Structs.RECT) As Boolean
     Public Declare Function GetParent Lib "user32.dll" (ByVal hWnd As IntPtr) As IntPtr
     Public Declare Function GetWindowLong Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As IntPtr
     ' The pointer-sized forms, which user32 exports only in a 64-bit process.
     Public Declare Function GetWindowLongPtr Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As IntPtr
-    Public Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As stucts.RECT) As Boolean
+    Public Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As IntPtr, ByRef lpRect As Structs.RECT) As Boolean
     Public Declare Function SendMessage Lib "user32.dll " (ByVal hwnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
     Public Declare Function SetParent Lib "user32.dll" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
     Public Declare Function SetWindowLong Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As CallProc) As Integer
@@ -29,12 +29,12 @@ Friend Class Common
     Private Shared Function acCallWndProc(ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
         ' &H3 is WM_MOVE; the panel is realigned unless Com.Unistalled is set.
         If msg = &H3 AndAlso Not Com.Unistalled Then
-            Dim cRECT As New stucts.RECT()
+            Dim cRECT As New Structs.RECT()
             GetClientRect(hWnd, cRECT)
             Dim p As New Point(cRECT.Left, cRECT.Top)
             ClientToScreen(hWnd, p)
 
-            Dim windowRect As New stucts.RECT()
+            Dim windowRect As New Structs.RECT()
             GetWindowRect(acClientHwnd, windowRect)
             ' The panel's position is the drawing area's screen corner minus the main client
             ' origin, e.g. (300,200) - (250,150) = (50,50); &H41 keeps the size and shows it.
@@ -45,13 +45,13 @@ Friend Class Common
 
     Private Shared Function ctCallWndProc(ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
         
-        Dim windowRect As New stucts.RECT()
+        Dim windowRect As New Structs.RECT()
 
         If Not Com.Unistalled Then
             Select Case msg
                 ' WM_SIZE: the width follows the drawing area and the height stays 24.
                 Case &H5
-                    Dim cRECT As New stucts.RECT()
+                    Dim cRECT As New Structs.RECT()
                     GetClientRect(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, cRECT)
                     Dim p As New Point(cRECT.Left, cRECT.Top)
                     ClientToScreen(Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Handle, p)
@@ -66,7 +66,7 @@ Friend Class Common
                 ' procedure sees it.
                 Case &H83
                     If wParam <> IntPtr.Zero Then
-                        Dim o As stucts.NCCALCSIZE_PARAMS = CType(Marshal.PtrToStructure(lParam, GetType(stucts.NCCALCSIZE_PARAMS)), stucts.NCCALCSIZE_PARAMS)
+                        Dim o As Structs.NCCALCSIZE_PARAMS = CType(Marshal.PtrToStructure(lParam, GetType(Structs.NCCALCSIZE_PARAMS)), Structs.NCCALCSIZE_PARAMS)
                         o.rgrc(0).Top += Com.PureN.Height - 2
                         Marshal.StructureToPtr(o, lParam, True)
                     End If

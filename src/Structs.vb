@@ -1,7 +1,7 @@
 Option Explicit On
 Option Strict On
 Imports System.Runtime.InteropServices
-Module stucts
+Module Structs
 
 
 

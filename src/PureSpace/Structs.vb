@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 Namespace PureSpace
 
 <StructLayout(LayoutKind.Sequential)> _
-Friend Class stucts
+Friend Class Structs
     Friend Structure NCCALCSIZE_PARAMS
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=3)> _
         Public rgrc() As RECT
