@@ -58,10 +58,10 @@ Partial Public Class DocumentsTabPanel  '边缘面板
             End If
             tbn.AutoToolTip = False
 
-            AddHandler Doc.Database.ObjectModified, AddressOf Nots      '添加文档关联事件
-            AddHandler Doc.CommandEnded, AddressOf Sats                 '添加文档关联事件
+            AddHandler Doc.Database.ObjectModified, AddressOf Database_ObjectModified      '添加文档关联事件
+            AddHandler Doc.CommandEnded, AddressOf Document_CommandEnded                 '添加文档关联事件
 
-            AddHandler Doc.ImpliedSelectionChanged, AddressOf Sc
+            AddHandler Doc.ImpliedSelectionChanged, AddressOf Document_ImpliedSelectionChanged
 
         Next
 
@@ -98,10 +98,10 @@ Partial Public Class DocumentsTabPanel  '边缘面板
         DocsPanels.Items.Add(tbn)                                   '添加至列表
         tbn.ActiveDoc = True                                                '激活选择必须在添加列表以后
         tbn.Checked = True
-        AddHandler s.Database.ObjectModified, AddressOf Nots        '添加文档关联事件
+        AddHandler s.Database.ObjectModified, AddressOf Database_ObjectModified        '添加文档关联事件
 
-        AddHandler s.CommandEnded, AddressOf Sats                   '添加文档关联事件
-        AddHandler s.ImpliedSelectionChanged, AddressOf Sc
+        AddHandler s.CommandEnded, AddressOf Document_CommandEnded                   '添加文档关联事件
+        AddHandler s.ImpliedSelectionChanged, AddressOf Document_ImpliedSelectionChanged
         ' Each opened drawing is stored under its full name with the value "Opened". DelDocs
         ' removes it, so names left after a crash show what was open. OpenSubKey does not create
         ' the key, so it must already exist.
@@ -122,7 +122,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
     End Sub
 
 
-    Private Sub Nots(sender As Object, e As ObjectEventArgs)
+    Private Sub Database_ObjectModified(sender As Object, e As ObjectEventArgs)
         ' Strips any star before adding one, so repeated modifications leave exactly one star. The
         ' star goes on the active tab whichever database raised the event.
         ActiveTbn.Text = ActiveTbn.Text.Replace("*", "") + "*"
@@ -131,7 +131,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
     ''' <summary>
     ''' 选择集变化，交给悬浮菜单（UseMM关闭时SelectChange不做任何事）
     ''' </summary>
-    Private Sub Sc(sender As Object, e As EventArgs)
+    Private Sub Document_ImpliedSelectionChanged(sender As Object, e As EventArgs)
         SelectChange(sender, e)
     End Sub
 
@@ -148,7 +148,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    Private Sub Sats(sender As Object, e As CommandEventArgs)
+    Private Sub Document_CommandEnded(sender As Object, e As CommandEventArgs)
         Dim cmdName As String = UCase(e.GlobalCommandName)
         ' Substring match, so every command whose name contains SAVE lands here. The title is
         ' refreshed because the name may change on save, and the version is re-read from the saved
@@ -364,7 +364,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
                     Dim Btn As ToolstripButtonWithCloseButton = sender
                     ' A press in the close area starts neither a drag nor a switch.
                     If Btn.InCloseRegionA Then DragTbn = Nothing : Exit Sub
-                    PO = Control.MousePosition
+                    TbnDownPoint = Control.MousePosition
 
                     ' Tabs in the overflow menu are not dragged.
                     If Btn.Placement <> ToolStripItemPlacement.Overflow Then
@@ -382,7 +382,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
                         ' DoDragDrop does not return until the drag ends, so the pointer here is
                         ' compared with where the press began. A move under 2 counts as a click
                         ' that switches drawings, and a longer move counts as a drag only.
-                        If Point2Point(PO, Control.MousePosition) < 2 Then
+                        If Point2Point(TbnDownPoint, Control.MousePosition) < 2 Then
                             Dim activeDoc = Application.DocumentManager.MdiActiveDocument
                             If Not Object.Equals(activeDoc, sender.tag.doc) Then
                                 Application.DocumentManager.MdiActiveDocument = sender.tag.doc

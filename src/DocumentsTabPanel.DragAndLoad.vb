@@ -6,9 +6,9 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub CloseMeExit_Click(sender As Object, e As EventArgs) Handles CloseMeExit.Click
 
-        If Pare IsNot Nothing Then
-            If Not Pare.Choosed Then
-                Dim dwg As Document = Pare.Tag.doc
+        If MenuTbn IsNot Nothing Then
+            If Not MenuTbn.Choosed Then
+                Dim dwg As Document = MenuTbn.Tag.doc
                 ' A name containing ":" is treated as a full path on disk, so it can be saved in
                 ' place; any other name goes through the close command instead.
                 If dwg.Name.Contains(":") Then
@@ -56,9 +56,9 @@ Partial Public Class DocumentsTabPanel
         End If
     End Sub
     Private Sub DisCardMeExit_Click(sender As Object, e As EventArgs) Handles DisCardMeExit.Click
-        If Pare IsNot Nothing Then
-            If Not Pare.Choosed Then
-                Dim dwg As Document = Pare.Tag.doc
+        If MenuTbn IsNot Nothing Then
+            If Not MenuTbn.Choosed Then
+                Dim dwg As Document = MenuTbn.Tag.doc
                 ' Unsaved changes are dropped, and no backup is made on this path.
                 dwg.CloseAndDiscard()
             Else
@@ -81,8 +81,8 @@ Partial Public Class DocumentsTabPanel
     Private Sub Rmenu_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Rmenu.Opening
         ' If the tab is not part of a multi-selection, the single-file menu is shown. Per-file
         ' items need a path on disk.
-        If Not Pare.Choosed Then
-            If CStr(Pare.Tag.doc.name).Contains(":") Then
+        If Not MenuTbn.Choosed Then
+            If CStr(MenuTbn.Tag.doc.name).Contains(":") Then
                 ShowInDirs.Enabled = True
                 OpenInNewProcess.Enabled = True
                 CopyToSys.Enabled = True
@@ -97,7 +97,7 @@ Partial Public Class DocumentsTabPanel
                 PasteToSTicks.Enabled = False
                 SendMeTo.Enabled = False
             End If
-            If Pare.CloseLock Then
+            If MenuTbn.CloseLock Then
                 LockMe.Text = My.Resources.Unlock
             Else
                 LockMe.Text = My.Resources.Lock
@@ -110,7 +110,7 @@ Partial Public Class DocumentsTabPanel
             End If
             If IsShowFileIcon Then
                 OnlyICON.Enabled = True
-                If Pare.DisplayStyle = ToolStripItemDisplayStyle.Image Then
+                If MenuTbn.DisplayStyle = ToolStripItemDisplayStyle.Image Then
                     OnlyICON.Text = My.Resources.IconAndText
                 Else
                     OnlyICON.Text = My.Resources.OnlyIcon
@@ -140,39 +140,39 @@ Partial Public Class DocumentsTabPanel
         If ShowMenuAni Then
             Try
                 ' The previous animation timer is disposed before a new one is made. On the first
-                ' opening T is Nothing, and the exception is ignored.
-                T.Dispose()
+                ' opening AniTimer is Nothing, and the exception is ignored.
+                AniTimer.Dispose()
             Catch ex As Exception
 
             End Try
             ' The menu fades in from 0.1 opacity. Each 10 ms tick adds 0.1 and moves the menu down
             ' 1 px, for ten ticks, so it ends 10 px lower.
             Rmenu.Opacity = 0.1
-            T = New Timer
-            T.Interval = 10
-            AddHandler T.Tick, AddressOf ticked2
-            XX = 0
-            T.Start()
+            AniTimer = New Timer
+            AniTimer.Interval = 10
+            AddHandler AniTimer.Tick, AddressOf RmenuFade_Tick
+            AniStep = 0
+            AniTimer.Start()
         End If
     End Sub
-    Private Sub ticked2(sender As Object, e As EventArgs)
-        If XX >= 10 Then
-            T.Stop()
+    Private Sub RmenuFade_Tick(sender As Object, e As EventArgs)
+        If AniStep >= 10 Then
+            AniTimer.Stop()
         Else
-            XX += 1
+            AniStep += 1
             Rmenu.Top += 1
             Rmenu.Opacity += 0.1
         End If
     End Sub
-    Private Sub ticked5(sender As Object, e As EventArgs)
-        ' Starting from XX = 0, the frames run 1, 2, 3, 2, 1, then frame 0 is shown and the timer
+    Private Sub WorkGroupBlink_Tick(sender As Object, e As EventArgs)
+        ' Starting from AniStep = 0, the frames run 1, 2, 3, 2, 1, then frame 0 is shown and the timer
         ' stops.
-        If XX = 6 Then
+        If AniStep = 6 Then
             WorkGroup.Image = CType(Com.WG(0), Image)
-            T.Stop()
+            AniTimer.Stop()
         Else
-            XX += 1
-            Select Case XX
+            AniStep += 1
+            Select Case AniStep
                 Case 0
                     WorkGroup.Image = CType(Com.WG(0), Image)
                 Case 1, 5
@@ -186,7 +186,7 @@ Partial Public Class DocumentsTabPanel
     End Sub
     Private Sub Rmenu_Closing(sender As Object, e As ToolStripDropDownClosingEventArgs) Handles Rmenu.Closing
         ' This restores the Checked state saved in PreCheck.
-        Pare.Checked = PreCheck
+        MenuTbn.Checked = PreCheck
         HasLoaddwgs = False
         MoreDwgs.Text = "相关文件"
         ShowInDirs.Visible = True
@@ -204,7 +204,7 @@ Partial Public Class DocumentsTabPanel
         LockMe.Visible = True
         Try
             ' The fade timer is stopped here, in case the menu closes before the fade finishes.
-            T.Dispose()
+            AniTimer.Dispose()
         Catch ex As Exception
 
         End Try

@@ -17,16 +17,16 @@ Partial Public Class DocumentsTabPanel
     Private Sub Tbn_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
 
         TbnisMouseDown = False
-        ' Pare is cleared on every button release and set again only by a right click. Menu
-        ' handlers that test Pare therefore act only right after a right click on a tab.
-        Pare = Nothing
+        ' MenuTbn is cleared on every button release and set again only by a right click. Menu
+        ' handlers that test MenuTbn therefore act only right after a right click on a tab.
+        MenuTbn = Nothing
 
         If e.Button = MouseButtons.Right Then
-            Pare = sender
+            MenuTbn = sender
 
             ' A right click on a tab outside the selection drops the whole multi-selection. Only
             ' the active drawing's tab stays checked.
-            If Pare.Choosed = False Then
+            If MenuTbn.Choosed = False Then
                 For i = 0 To DocsPanels.Items.Count - 1
                     Dim px As ToolstripButtonWithCloseButton = DocsPanels.Items(i)
 
@@ -42,8 +42,8 @@ Partial Public Class DocumentsTabPanel
 
             ' PreCheck keeps the tab's checked state from before it is forced checked while the
             ' menu is open.
-            PreCheck = Pare.Checked
-            Pare.Checked = True
+            PreCheck = MenuTbn.Checked
+            MenuTbn.Checked = True
 
             If ShowMenuAni Then
                 ' With the fade on, the menu opens 10 pixels higher than the pointer.
@@ -58,30 +58,30 @@ Partial Public Class DocumentsTabPanel
 
                 If sender.choosed = False Then
 
-                    Dim adot As Document = sender.Tag.doc
+                    Dim dwg As Document = sender.Tag.doc
 
 
                     ' Only names containing ":" are treated as paths on disk. Any other document
                     ' is closed through the Close command, so AutoCAD runs its own prompts for it.
-                    If adot.Name.Contains(":") Then
+                    If dwg.Name.Contains(":") Then
 
-                        If Not adot.AcadDocument.saved Then
+                        If Not dwg.AcadDocument.saved Then
                             ' Cancel, or closing the box, matches no case, so the drawing stays
                             ' open. Yes writes the backup before saving over the file.
-                            Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(adot.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
+                            Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(dwg.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
                                 Case MsgBoxResult.Yes
                                     If SaveBak Then
-                                        SaveABak(adot.Name)
+                                        SaveABak(dwg.Name)
                                     End If
-                                    adot.CloseAndSave(adot.Name)
+                                    dwg.CloseAndSave(dwg.Name)
                                 Case MsgBoxResult.No
-                                    adot.CloseAndDiscard()
+                                    dwg.CloseAndDiscard()
                             End Select
                         Else
-                            adot.CloseAndDiscard()
+                            dwg.CloseAndDiscard()
                         End If
                     Else
-                        adot.SendStringToExecute("Close ", True, False, False)
+                        dwg.SendStringToExecute("Close ", True, False, False)
                     End If
 
                 Else
@@ -100,19 +100,19 @@ Partial Public Class DocumentsTabPanel
 
                     For Each tbn In Choosed
 
-                        Dim adot As Document = tbn.Tag.doc
+                        Dim dwg As Document = tbn.Tag.doc
 
-                        If adot.Name.Contains(":") Then
+                        If dwg.Name.Contains(":") Then
 
-                            If Not adot.AcadDocument.saved Then
-                                Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(adot.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
+                            If Not dwg.AcadDocument.saved Then
+                                Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(dwg.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
                                     Case MsgBoxResult.Yes
                                         If SaveBak Then
-                                            SaveABak(adot.Name)
+                                            SaveABak(dwg.Name)
                                         End If
-                                        adot.CloseAndSave(adot.Name)
+                                        dwg.CloseAndSave(dwg.Name)
                                     Case MsgBoxResult.No
-                                        adot.CloseAndDiscard()
+                                        dwg.CloseAndDiscard()
                                     ' Cancel skips only this drawing. The remaining chosen
                                     ' drawings are still asked. This tab loses its selection and
                                     ' is left checked only if it is the active drawing.
@@ -124,10 +124,10 @@ Partial Public Class DocumentsTabPanel
                                         End If
                                 End Select
                             Else
-                                adot.CloseAndDiscard()
+                                dwg.CloseAndDiscard()
                             End If
                         Else
-                            adot.SendStringToExecute("Close ", True, False, False)
+                            dwg.SendStringToExecute("Close ", True, False, False)
                         End If
 
                     Next
@@ -143,26 +143,26 @@ Partial Public Class DocumentsTabPanel
             If MidClose AndAlso Not sender.CloseLock Then
                 If sender.choosed = False Then
 
-                    Dim adot As Document = sender.Tag.doc
+                    Dim dwg As Document = sender.Tag.doc
 
 
-                    If adot.Name.Contains(":") Then
+                    If dwg.Name.Contains(":") Then
 
-                        If Not adot.AcadDocument.saved Then
-                            Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(adot.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
+                        If Not dwg.AcadDocument.saved Then
+                            Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(dwg.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
                                 Case MsgBoxResult.Yes
                                     If SaveBak Then
-                                        SaveABak(adot.Name)
+                                        SaveABak(dwg.Name)
                                     End If
-                                    adot.CloseAndSave(adot.Name)
+                                    dwg.CloseAndSave(dwg.Name)
                                 Case MsgBoxResult.No
-                                    adot.CloseAndDiscard()
+                                    dwg.CloseAndDiscard()
                             End Select
                         Else
-                            adot.CloseAndDiscard()
+                            dwg.CloseAndDiscard()
                         End If
                     Else
-                        adot.SendStringToExecute("Close ", True, False, False)
+                        dwg.SendStringToExecute("Close ", True, False, False)
                     End If
 
                 Else
@@ -178,19 +178,19 @@ Partial Public Class DocumentsTabPanel
 
                     For Each tbn In Choosed
 
-                        Dim adot As Document = tbn.Tag.doc
+                        Dim dwg As Document = tbn.Tag.doc
 
-                        If adot.Name.Contains(":") Then
+                        If dwg.Name.Contains(":") Then
 
-                            If Not adot.AcadDocument.saved Then
-                                Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(adot.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
+                            If Not dwg.AcadDocument.saved Then
+                                Select Case MsgBox("是否保存对 " + FileIO.FileSystem.GetName(dwg.Name) + " 的更改？", vbYesNoCancel Or vbQuestion Or vbDefaultButton1, "AutoCAD")
                                     Case MsgBoxResult.Yes
                                         If SaveBak Then
-                                            SaveABak(adot.Name)
+                                            SaveABak(dwg.Name)
                                         End If
-                                        adot.CloseAndSave(adot.Name)
+                                        dwg.CloseAndSave(dwg.Name)
                                     Case MsgBoxResult.No
-                                        adot.CloseAndDiscard()
+                                        dwg.CloseAndDiscard()
                                     Case Else
                                         tbn.Choosed = False
                                         tbn.Checked = False
@@ -199,10 +199,10 @@ Partial Public Class DocumentsTabPanel
                                         End If
                                 End Select
                             Else
-                                adot.CloseAndDiscard()
+                                dwg.CloseAndDiscard()
                             End If
                         Else
-                            adot.SendStringToExecute("Close ", True, False, False)
+                            dwg.SendStringToExecute("Close ", True, False, False)
                         End If
 
                     Next
@@ -289,7 +289,7 @@ Partial Public Class DocumentsTabPanel
     Private Sub SaveAllThenExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveAllThenExit.Click
 
 
-        Dim adot As Document = Nothing
+        Dim dwg As Document = Nothing
         ' A snapshot of the tabs is taken because closing drawings may change DocsPanels.Items.
         ' With no tabs, the array has length 0 and the loop does nothing.
         Dim tbns(DocsPanels.Items.Count - 1) As Object
@@ -298,15 +298,15 @@ Partial Public Class DocumentsTabPanel
             ' Each drawing has its own Try, so one failure does not stop the others.
             Try
                 Dim tbnd As ToolStripButton = tbno
-                adot = tbnd.Tag.doc
-                If adot.Name.Contains(":") Then
+                dwg = tbnd.Tag.doc
+                If dwg.Name.Contains(":") Then
                     If SaveBak Then
-                        SaveABak(adot.Name)
+                        SaveABak(dwg.Name)
                     End If
-                    adot.CloseAndSave(adot.Name)
+                    dwg.CloseAndSave(dwg.Name)
                 Else
                     ' The trailing space ends the command, as Enter would.
-                    adot.SendStringToExecute("close ", True, False, False)
+                    dwg.SendStringToExecute("close ", True, False, False)
                 End If
             Catch ex As Exception
 
@@ -319,14 +319,14 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub NoSaveThenExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NoSaveThenExit.Click
 
-        Dim adot As Document = Nothing
+        Dim dwg As Document = Nothing
         Dim tbns(DocsPanels.Items.Count - 1) As Object
         DocsPanels.Items.CopyTo(tbns, 0)
         For Each tbno In tbns
             Try
                 Dim tbnd As ToolStripButton = tbno
-                adot = tbnd.Tag.doc
-                adot.CloseAndDiscard()
+                dwg = tbnd.Tag.doc
+                dwg.CloseAndDiscard()
             Catch ex As Exception
 
             End Try
@@ -339,25 +339,25 @@ Partial Public Class DocumentsTabPanel
     Private Sub SaveAndCloseAll_Click(sender As Object, e As EventArgs) Handles SaveAndCloseAll.Click
 
         ' This is the same as SaveAllThenExit, but AutoCAD is left running.
-        Dim adot As Document = Nothing
+        Dim dwg As Document = Nothing
         Dim tbns(DocsPanels.Items.Count - 1) As Object
         DocsPanels.Items.CopyTo(tbns, 0)
 
         For Each tbno In tbns
             Try
                 Dim tbnd As ToolStripButton = tbno
-                adot = tbnd.Tag.doc
+                dwg = tbnd.Tag.doc
 
-                If adot.Name.Contains(":") Then
+                If dwg.Name.Contains(":") Then
 
                     If SaveBak Then
-                        SaveABak(adot.Name)
+                        SaveABak(dwg.Name)
                     End If
 
-                    adot.CloseAndSave(adot.Name)
+                    dwg.CloseAndSave(dwg.Name)
 
                 Else
-                    adot.SendStringToExecute("close ", True, False, False)
+                    dwg.SendStringToExecute("close ", True, False, False)
                 End If
 
             Catch ex As Exception
@@ -369,16 +369,16 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub CloseNotSave_Click(sender As Object, e As EventArgs) Handles CloseNotSave.Click
 
-        Dim adot As Document = Nothing
+        Dim dwg As Document = Nothing
         Dim tbns(DocsPanels.Items.Count - 1) As Object
         DocsPanels.Items.CopyTo(tbns, 0)
 
         For Each tbno In tbns
             Try
                 Dim tbnd As ToolStripButton = tbno
-                adot = tbnd.Tag.doc
+                dwg = tbnd.Tag.doc
 
-                adot.CloseAndDiscard()
+                dwg.CloseAndDiscard()
 
             Catch ex As Exception
 
@@ -389,7 +389,7 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub SaveAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveAll.Click
 
-        Dim adot As Document = Nothing
+        Dim dwg As Document = Nothing
         Dim tbns(DocsPanels.Items.Count - 1) As Object
         DocsPanels.Items.CopyTo(tbns, 0)
 
@@ -397,28 +397,28 @@ Partial Public Class DocumentsTabPanel
 
             Try
                 Dim tbnd As ToolstripButtonWithCloseButton = tbno
-                adot = tbnd.Tag.doc
-                If adot.Name.Contains(":") Then
+                dwg = tbnd.Tag.doc
+                If dwg.Name.Contains(":") Then
 
                     If SaveBak Then
-                        SaveABak(adot.Name)
+                        SaveABak(dwg.Name)
                     End If
 
                     ' The document is locked for the save, because this runs from a UI event and
                     ' not from inside a command.
                     Try
-                        Using adot.LockDocument()
-                            adot.AcadDocument.Save()
+                        Using dwg.LockDocument()
+                            dwg.AcadDocument.Save()
                         End Using
                     Catch ex As Exception
                         ' A failed direct save is handed to QSAVE, as in SaveMe_Click; the tab
                         ' keeps its "*" until that save is done.
-                        adot.SendStringToExecute("qsave ", True, False, False)
+                        dwg.SendStringToExecute("qsave ", True, False, False)
                         Continue For
                     End Try
 
                 Else
-                    adot.SendStringToExecute("save ", True, False, False)
+                    dwg.SendStringToExecute("save ", True, False, False)
                 End If
                 ' The tab text is refreshed after the save, so the "*" goes with it.
                 tbnd.HText = tbnd.Text.Replace("*", "")
@@ -473,36 +473,36 @@ Partial Public Class DocumentsTabPanel
 
         If ShowMenuAni Then
             Try
-                ' The previous fade timer is disposed. On the first opening T is Nothing, and that
+                ' The previous fade timer is disposed. On the first opening AniTimer is Nothing, and that
                 ' exception is ignored.
-                T.Dispose()
+                AniTimer.Dispose()
             Catch ex As Exception
 
             End Try
 
-            ' The menu starts at 0.1 opacity and gains 0.1 every 20 ms. After 10 steps XX reaches
+            ' The menu starts at 0.1 opacity and gains 0.1 every 20 ms. After 10 steps AniStep reaches
             ' 10 and the timer stops on the next tick.
             MainMenu.DropDown.Opacity = 0.1
-            T = New Timer
-            T.Interval = 20
-            ' ticked6 and ticked7 use the same T and XX, so only one fade can run at a time.
-            AddHandler T.Tick, AddressOf ticked3
-            XX = 0
+            AniTimer = New Timer
+            AniTimer.Interval = 20
+            ' ExtraEditFade_Tick and SysDwgFade_Tick use the same AniTimer and AniStep, so only one fade can run at a time.
+            AddHandler AniTimer.Tick, AddressOf MainMenuFade_Tick
+            AniStep = 0
 
-            T.Start()
+            AniTimer.Start()
         End If
 
     End Sub
 
 
     ''' <summary>
-    ''' Disposing T on close stops a fade that is still running.
+    ''' Disposing AniTimer on close stops a fade that is still running.
     ''' </summary>
     Private Sub MainMenu_DropDownClosed(sender As Object, e As EventArgs) Handles MainMenu.DropDownClosed
 
         If ShowMenuAni Then
             Try
-                T.Dispose()
+                AniTimer.Dispose()
             Catch ex As Exception
 
             End Try
@@ -510,72 +510,72 @@ Partial Public Class DocumentsTabPanel
 
     End Sub
 
-    Private Sub ticked6(sender As Object, e As EventArgs)
+    Private Sub ExtraEditFade_Tick(sender As Object, e As EventArgs)
 
-        ' XX counts the steps taken. At 10 the fade is finished.
-        If XX >= 10 Then
-            T.Stop()
+        ' AniStep counts the steps taken. At 10 the fade is finished.
+        If AniStep >= 10 Then
+            AniTimer.Stop()
         Else
-            XX += 1
+            AniStep += 1
             ExtraEdit.Opacity += 0.1
         End If
     End Sub
-    Private Sub ticked7(sender As Object, e As EventArgs)
+    Private Sub SysDwgFade_Tick(sender As Object, e As EventArgs)
 
-        If XX >= 10 Then
-            T.Stop()
+        If AniStep >= 10 Then
+            AniTimer.Stop()
         Else
-            XX += 1
+            AniStep += 1
             SysDwg.Opacity += 0.1
         End If
     End Sub
-    Private Sub ticked3(sender As Object, e As EventArgs)
+    Private Sub MainMenuFade_Tick(sender As Object, e As EventArgs)
 
-        If XX >= 10 Then
-            T.Stop()
+        If AniStep >= 10 Then
+            AniTimer.Stop()
         Else
-            XX += 1
+            AniStep += 1
             MainMenu.DropDown.Opacity += 0.1
         End If
 
     End Sub
 
     Private Sub ShowInDirs_Click(sender As Object, e As System.EventArgs) Handles ShowInDirs.Click
-        If Pare IsNot Nothing Then
+        If MenuTbn IsNot Nothing Then
             ' Explorer opens the folder with the file selected. The path is quoted so that spaces
             ' stay part of it.
-            Shell("Explorer /select,""" & Pare.Tag.doc.name & """", AppWinStyle.NormalFocus)
+            Shell("Explorer /select,""" & MenuTbn.Tag.doc.name & """", AppWinStyle.NormalFocus)
         End If
 
     End Sub
 
     Private Sub SaveMe_Click(sender As Object, e As EventArgs) Handles SaveMe.Click
-        If Pare IsNot Nothing Then
+        If MenuTbn IsNot Nothing Then
 
             ' Without a multi-selection, only the right-clicked tab is saved.
-            If Not Pare.Choosed Then
+            If Not MenuTbn.Choosed Then
 
-                If Pare.Tag.doc.name.ToString.Contains(":") Then
+                If MenuTbn.Tag.doc.name.ToString.Contains(":") Then
                     Try
-                        Dim adot As Document = Pare.Tag.doc
+                        Dim dwg As Document = MenuTbn.Tag.doc
                         If SaveBak Then
-                            SaveABak(adot.Name)
+                            SaveABak(dwg.Name)
                         End If
 
-                        Using adot.LockDocument()
-                            adot.AcadDocument.Save()
+                        Using dwg.LockDocument()
+                            dwg.AcadDocument.Save()
                         End Using
 
                         ' After a direct save, the tab text is reset to the file name alone.
-                        Pare.HText = FileIO.FileSystem.GetName(adot.Name)
+                        MenuTbn.HText = FileIO.FileSystem.GetName(dwg.Name)
                     Catch ex As Exception
                         ' If the direct save fails, QSAVE is queued so that AutoCAD handles the
                         ' save.
-                        Pare.Tag.doc.SendStringToExecute("qsave ", True, False, False)
+                        MenuTbn.Tag.doc.SendStringToExecute("qsave ", True, False, False)
                     End Try
                 Else
                     ' A drawing without a path goes to SAVE, which asks for a file name.
-                    Pare.Tag.doc.SendStringToExecute("save ", True, False, False)
+                    MenuTbn.Tag.doc.SendStringToExecute("save ", True, False, False)
                 End If
             Else
 
@@ -593,16 +593,16 @@ Partial Public Class DocumentsTabPanel
                 For Each tbn In Choosed
                     If tbn.Tag.doc.name.ToString.Contains(":") Then
                         Try
-                            Dim adot As Document = tbn.Tag.doc
+                            Dim dwg As Document = tbn.Tag.doc
                             If SaveBak Then
-                                SaveABak(adot.Name)
+                                SaveABak(dwg.Name)
                             End If
 
-                            Using adot.LockDocument()
-                                adot.AcadDocument.Save()
+                            Using dwg.LockDocument()
+                                dwg.AcadDocument.Save()
                             End Using
 
-                            tbn.HText = FileIO.FileSystem.GetName(adot.Name)
+                            tbn.HText = FileIO.FileSystem.GetName(dwg.Name)
                         Catch ex As Exception
                             tbn.Tag.doc.SendStringToExecute("qsave ", True, False, False)
                         End Try

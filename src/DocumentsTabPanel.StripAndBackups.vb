@@ -47,17 +47,17 @@ Partial Public Class DocumentsTabPanel
     End Sub
 
 
-    Private Sub ticked9(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RmenuGrow_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-        If XX >= 10 Then
+        If AniStep >= 10 Then
             Rmenu.Region = New System.Drawing.Region(New Rectangle(0, 0, Rmenu.Width, Rmenu.Height))
-            T.Stop()
+            AniTimer.Stop()
         Else
-            XX = XX + 1
+            AniStep = AniStep + 1
             ' Over 10 ticks of 20 ms, the visible region grows from the initial menu size by one
             ' delta per tick. For example, a width of 100 with DeltX 10 goes 110, 120 … 200. After
             ' that the full menu is shown and the timer stops.
-            Rmenu.Region = New System.Drawing.Region(New Rectangle(0, 0, IniRmenuSize(0) + DeltX * XX, IniRmenuSize(1) + DeltY * XX))
+            Rmenu.Region = New System.Drawing.Region(New Rectangle(0, 0, IniRmenuSize(0) + DeltX * AniStep, IniRmenuSize(1) + DeltY * AniStep))
         End If
     End Sub
 
@@ -113,34 +113,34 @@ Partial Public Class DocumentsTabPanel
         Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbLf & "备份保存在 " & NewBakDWG & vbLf)
     End Sub
     Private Sub MakeABak_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MakeABak.Click
-        SaveABak(Pare.Tag.doc.name)
+        SaveABak(MenuTbn.Tag.doc.name)
     End Sub
     Private Sub BakManager_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BakManager.Click
         Dim Bm As New BakManagerForm
         Bm.ShowDialog()
     End Sub
-    Private Sub ReNameMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyToSys.Click
-        Dim T1 As Array = Array.CreateInstance(Type.GetType("System.String"), 1)
-        T1.SetValue(Pare.Tag.doc.name, 0)
+    Private Sub CopyToSys_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyToSys.Click
+        Dim FileNames As Array = Array.CreateInstance(Type.GetType("System.String"), 1)
+        FileNames.SetValue(MenuTbn.Tag.doc.name, 0)
         ' "FileNameW" holds a one-element string array. Passing True keeps the data on the
         ' clipboard after this process exits.
-        Dim T2 As New DataObject("FileNameW", T1)
-        Clipboard.SetDataObject(T2, True)
+        Dim FileData As New DataObject("FileNameW", FileNames)
+        Clipboard.SetDataObject(FileData, True)
     End Sub
     Private Sub SysDwg_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles SysDwg.Opening
 
         If ShowMenuAni Then
             ' Any earlier animation timer is disposed first, so only one animation drives the
             ' menu.
-            Try : Call T.Dispose() : Catch ex As Exception
+            Try : Call AniTimer.Dispose() : Catch ex As Exception
 
             End Try
             SysDwg.Opacity = 0.1
-            T = New Windows.Forms.Timer
-            T.Interval = 20
-            AddHandler T.Tick, AddressOf ticked7
-            XX = 0
-            Call T.Start()
+            AniTimer = New Windows.Forms.Timer
+            AniTimer.Interval = 20
+            AddHandler AniTimer.Tick, AddressOf SysDwgFade_Tick
+            AniStep = 0
+            Call AniTimer.Start()
         Else
             SysDwg.Opacity = 1
         End If
@@ -205,7 +205,7 @@ Partial Public Class DocumentsTabPanel
         ' The copy runs on its own thread so the overwrite and progress dialogs don't block
         ' AutoCAD. Cancelling does nothing instead of raising an exception.
         Dim SendDoc As New Threading.Thread(AddressOf Copyto)
-        DocName = Pare.Tag.doc.name
+        DocName = MenuTbn.Tag.doc.name
         Target = sender.tag & FileIO.FileSystem.GetName(DocName)
         SendDoc.Start(New String() {DocName, Target})
     End Sub
@@ -288,7 +288,7 @@ Partial Public Class DocumentsTabPanel
         If DocsPanels.GetItemAt(e.Location) IsNot Nothing Then Exit Sub
         If InAddNewDwgRegion Then DownAddRegion = True : DocsPanels.Refresh()
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            OOldP = Control.MousePosition
+            StripDownPoint = Control.MousePosition
             CheckTime.Start()
         End If
     End Sub
@@ -328,7 +328,7 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub CheckTime_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckTime.Tick
         ' Long press: the menu opens only if the pointer is still where the left button went down.
-        CheckTime.Stop() : If Equals(OOldP, Control.MousePosition) = False Then Exit Sub
+        CheckTime.Stop() : If Equals(StripDownPoint, Control.MousePosition) = False Then Exit Sub
         SysDwg.Items.Clear()
 
         Dim K As Integer = ClosedFile.Count - 1
@@ -351,7 +351,7 @@ Partial Public Class DocumentsTabPanel
 
     '选择菜单部分事件
     Private Sub LockMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockMe.Click
-        Pare.CloseLock = Not Pare.CloseLock
+        MenuTbn.CloseLock = Not MenuTbn.CloseLock
     End Sub
 
     Private Sub ClipB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClipB.Click

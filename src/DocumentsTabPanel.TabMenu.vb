@@ -23,9 +23,9 @@ Partial Public Class DocumentsTabPanel
         Dim C = Application.DocumentManager.MdiActiveDocument
         ' The right-clicked tab's drawing is made active first, and the loop below keeps only the
         ' drawing whose name matches the active one.
-        If Not Object.Equals(Pare.Tag.doc, C) Then
-            Application.DocumentManager.MdiActiveDocument = Pare.Tag.doc
-            C = Pare.Tag.doc
+        If Not Object.Equals(MenuTbn.Tag.doc, C) Then
+            Application.DocumentManager.MdiActiveDocument = MenuTbn.Tag.doc
+            C = MenuTbn.Tag.doc
         End If
         Dim AD As Document = Nothing
         For rr% = 0 To DocsPanels.Items.Count - 1
@@ -73,8 +73,8 @@ Partial Public Class DocumentsTabPanel
     Private Sub hideMe_Click(sender As Object, e As EventArgs) Handles hideMe.Click
         ' If the right-clicked tab is not selected, only that tab is hidden. Otherwise every
         ' selected tab is hidden.
-        If Not Pare.Choosed Then
-            Pare.Visible = False
+        If Not MenuTbn.Choosed Then
+            MenuTbn.Visible = False
         Else
             Dim WillHide() As ToolstripButtonWithCloseButton = New ToolstripButtonWithCloseButton() {}
             For Each Tbn As ToolstripButtonWithCloseButton In DocsPanels.Items
@@ -115,9 +115,9 @@ Partial Public Class DocumentsTabPanel
     End Sub
 
     Private Sub PasteToTicks_Click(sender As Object, e As EventArgs) Handles PasteToSTicks.Click
-        If Pare.Choosed = False Then
-            Dim ddt As ToolstripButtonWithCloseButton = Pare
-            Dim docnameA$ = Pare.Tag.doc.name
+        If MenuTbn.Choosed = False Then
+            Dim ddt As ToolstripButtonWithCloseButton = MenuTbn
+            Dim docnameA$ = MenuTbn.Tag.doc.name
             ' Favourites are values under WorkGroupStick, and each value holds one full drawing
             ' name.
             Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
@@ -126,7 +126,7 @@ Partial Public Class DocumentsTabPanel
             For rr As Short = 0 To WgsN% - 1
                 ' A drawing that is already pinned is not written again. The code goes straight to
                 ' the animation and message.
-                If docnameA = DocsReg.GetValue(TarBs(rr)) Then DocsReg.Close() : GoTo 34900
+                If docnameA = DocsReg.GetValue(TarBs(rr)) Then DocsReg.Close() : GoTo ShowPinned
             Next rr
             ' The value name is "Stick" plus the current value count in three digits. With 4
             ' existing values, the new name is "Stick004".
@@ -150,38 +150,38 @@ Partial Public Class DocumentsTabPanel
                     Dim TarBs$() = DocsReg.GetValueNames
                     Dim WgsN% = TarBs.Length
                     For yy As Short = 0 To WgsN% - 1
-                        If docnameA = DocsReg.GetValue(TarBs(yy)) Then DocsReg.Close() : GoTo 34800
+                        If docnameA = DocsReg.GetValue(TarBs(yy)) Then DocsReg.Close() : GoTo NextChosen
                     Next yy
                     DocsReg.SetValue("Stick" & Format((WgsN%), "000"), docnameA)
                     DocsReg.Close()
                 End If
-34800:
+NextChosen:
                 ' Every selected tab is deselected, whether it was pinned now or already.
                 ddt.Choosed = False
                 ddt.Checked = False
                 If ddt.ActiveDoc Then ddt.Checked = True
             Next rr%
         End If
-34900:
+ShowPinned:
         If ShowMenuAni Then
-            ' T is shared by all menu animations, so the running timer is disposed before a new
+            ' AniTimer is shared by all menu animations, so the running timer is disposed before a new
             ' one starts.
-            Try : T.Dispose() : Catch ex As Exception : End Try
-            T = New System.Windows.Forms.Timer
-            T.Interval = 40
-            AddHandler T.Tick, AddressOf ticked5
-            XX = 0.0
-            T.Start()
+            Try : AniTimer.Dispose() : Catch ex As Exception : End Try
+            AniTimer = New System.Windows.Forms.Timer
+            AniTimer.Interval = 40
+            AddHandler AniTimer.Tick, AddressOf WorkGroupBlink_Tick
+            AniStep = 0.0
+            AniTimer.Start()
         End If
         ' This message is printed on every path, including when the drawing was already pinned.
         Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbLf + "选定文件已添加到收藏夹" & vbLf)
     End Sub
 
     Private Sub OnlyICON_Click(sender As Object, e As EventArgs) Handles OnlyICON.Click
-        If Pare.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText Then Pare.DisplayStyle = ToolStripItemDisplayStyle.Image Else Pare.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
+        If MenuTbn.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText Then MenuTbn.DisplayStyle = ToolStripItemDisplayStyle.Image Else MenuTbn.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
     End Sub
     Private Sub OpenInNewProcess_Click(sender As Object, e As EventArgs) Handles OpenInNewProcess.Click
-        Dim DOC As Document = Pare.Tag.doc
+        Dim DOC As Document = MenuTbn.Tag.doc
         Dim NA$ = DOC.Name
         Dim TA_k As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll", True)
         ' A setting of "1" saves without asking and skips the prompt.
@@ -215,7 +215,7 @@ CrePro:
     End Sub
     Private Sub SaveMeAs_Click(sender As Object, e As EventArgs) Handles SaveMeAs.Click
         Try
-            Dim DOC As Document = Pare.Tag.doc
+            Dim DOC As Document = MenuTbn.Tag.doc
             Dim SF As New SaveFileDialog
             Dim Ver As DwgVersion() = DOC.Database.GetSupportedSaveVersions
             SF.AddExtension = True
@@ -234,7 +234,7 @@ CrePro:
             End If
             ' The tab text is refreshed from the drawing name whether or not the dialog was
             ' accepted.
-            Pare.HText = FileIO.FileSystem.GetName(DOC.Name)
+            MenuTbn.HText = FileIO.FileSystem.GetName(DOC.Name)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -350,14 +350,14 @@ CrePro:
 
     Private Sub ExtraEdit_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ExtraEdit.Opening
         If ShowMenuAni Then
-            Try : T.Dispose() : Catch ex As Exception : End Try
-            ' The menu opens at 10% opacity, and ticked6 fades it in every 20 ms.
+            Try : AniTimer.Dispose() : Catch ex As Exception : End Try
+            ' The menu opens at 10% opacity, and ExtraEditFade_Tick fades it in every 20 ms.
             ExtraEdit.Opacity = 0.1
-            T = New System.Windows.Forms.Timer
-            T.Interval = 20
-            AddHandler T.Tick, AddressOf ticked6
-            XX = 0.0
-            T.Start()
+            AniTimer = New System.Windows.Forms.Timer
+            AniTimer.Interval = 20
+            AddHandler AniTimer.Tick, AddressOf ExtraEditFade_Tick
+            AniStep = 0.0
+            AniTimer.Start()
         End If
     End Sub
 
@@ -371,7 +371,7 @@ CrePro:
         ' The flag is set before the path check, so the list is built at most once, even for a
         ' drawing with no drive path.
         HasLoaddwgs = True
-        Dim ActDOC As Document = Pare.Tag.doc
+        Dim ActDOC As Document = MenuTbn.Tag.doc
         Dim DPAth$ = FileIO.FileSystem.GetParentPath(ActDOC.Name)
         If Not DPAth$.Contains(":") Then Exit Sub
         MoreDwgs.Text = "相关文件（" + FileIO.FileSystem.GetName(DPAth$) + "）"
@@ -387,10 +387,10 @@ CrePro:
                 ' a match is found.
                 If Tt.tag.doc.name = DwgFiles(rr) Then
                     ToolSIt(rr).Enabled = False
-                    GoTo 235000
+                    GoTo NextDwg
                 End If
             Next
-235000:
+NextDwg:
         Next rr
         Rmenu.Items.AddRange(ToolSIt)
         Dim DxfFiles$() = Directory.GetFiles(DPAth$, "*.dxf", SearchOption.TopDirectoryOnly)
@@ -406,26 +406,26 @@ CrePro:
                 For Each Tt In DocsPanels.Items
                     If Tt.tag.doc.name = DxfFiles(yy) Then
                         ToolSIt2(yy).Enabled = False
-                        GoTo 208900
+                        GoTo NextDxf
                     End If
                 Next
-208900:
+NextDxf:
             Next yy
             Rmenu.Items.AddRange(ToolSIt2)
             dwgsNum = DwgFiles.Length + DxfFiles.Length
         Else
             dwgsNum = DwgFiles.Length + DxfFiles.Length - 1
         End If
-        ' The menu's growth is split into tenths for ticked9. Integer division is used, so growing
+        ' The menu's growth is split into tenths for RmenuGrow_Tick. Integer division is used, so growing
         ' from 120 to 325 px wide gives DeltX = 20.
         DeltX = (Rmenu.Width - IniRmenuSize(0)) \ 10
         DeltY = (Rmenu.Height - IniRmenuSize(1)) \ 10
-        Try : T.Dispose() : Catch ex As Exception : End Try
-        T = New System.Windows.Forms.Timer
-        T.Interval = 10
-        AddHandler T.Tick, AddressOf ticked9
-        XX = 0.0
-        T.Start()
+        Try : AniTimer.Dispose() : Catch ex As Exception : End Try
+        AniTimer = New System.Windows.Forms.Timer
+        AniTimer.Interval = 10
+        AddHandler AniTimer.Tick, AddressOf RmenuGrow_Tick
+        AniStep = 0.0
+        AniTimer.Start()
 
     End Sub
 

@@ -85,7 +85,7 @@ Partial Public Class DocumentsTabPanel
     Dim crashs As Microsoft.Win32.RegistryKey
     Dim Docs() As Document
     Dim CurDoc As Document
-    Friend Pare As ToolstripButtonWithCloseButton
+    Friend MenuTbn As ToolstripButtonWithCloseButton
     Friend ActiveTbn1 As ToolstripButtonWithCloseButton
     Dim WhosParent As ToolStripButton
 
@@ -111,7 +111,7 @@ Partial Public Class DocumentsTabPanel
     Dim IniRmenuSize() As Integer
     Friend Averagewidth As Integer
     Dim DropFile As DataObject
-    Dim PO As Point
+    Dim TbnDownPoint As Point
     ''' <summary>
     ''' The list is created with the instance, so it starts empty rather than Nothing and callers
     ''' can add to it straight away.
@@ -119,8 +119,8 @@ Partial Public Class DocumentsTabPanel
     Friend ClosedFile As New List(Of String)
     Dim DragTbn As ToolstripButtonWithCloseButton
     Dim TbnisMouseDown As Boolean = False
-    Dim T As Timer
-    Dim XX As Double = 0
+    Dim AniTimer As Timer
+    Dim AniStep As Double = 0
     ''' <summary>
     ''' Stays Nothing until a bitmap is assigned, so any reader must allow for Nothing.
     ''' </summary>
@@ -132,7 +132,7 @@ Partial Public Class DocumentsTabPanel
     Dim InAddRegion1 As Boolean = False
     Dim DownAddRegion As Boolean = False
 
-    Dim OOldP As Point
+    Dim StripDownPoint As Point
 
     ''' <summary>
     ''' InitializeComponent must run before anything touches the fields above. Until it assigns them
