@@ -168,19 +168,19 @@ Partial Public Class DocumentsTabPanel
         ' Starting from AniStep = 0, the frames run 1, 2, 3, 2, 1, then frame 0 is shown and the timer
         ' stops.
         If AniStep = 6 Then
-            WorkGroup.Image = CType(Com.WG(0), Image)
+            WorkGroup.Image = Com.WG(0)
             AniTimer.Stop()
         Else
             AniStep += 1
             Select Case AniStep
                 Case 0
-                    WorkGroup.Image = CType(Com.WG(0), Image)
+                    WorkGroup.Image = Com.WG(0)
                 Case 1, 5
-                    WorkGroup.Image = CType(Com.WG(1), Image)
+                    WorkGroup.Image = Com.WG(1)
                 Case 2, 4
-                    WorkGroup.Image = CType(Com.WG(2), Image)
+                    WorkGroup.Image = Com.WG(2)
                 Case 3
-                    WorkGroup.Image = CType(Com.WG(3), Image)
+                    WorkGroup.Image = Com.WG(3)
             End Select
         End If
     End Sub
@@ -267,7 +267,6 @@ Partial Public Class DocumentsTabPanel
                     ' A new button is built rather than moving the item. It copies the Tag, state
                     ' and every handler of the dragged tab.
                     Dim T As New ToolstripButtonWithCloseButton
-                    T = New ToolstripButtonWithCloseButton
                     T.AutoToolTip = False
                     AddHandler T.MouseEnter, AddressOf Tbn_MouseEnter
                     AddHandler T.MouseUp, AddressOf Tbn_MouseUp
@@ -320,7 +319,6 @@ Partial Public Class DocumentsTabPanel
         If i <> TC Then
             If files.Length = 1 And files(0) = DragTbn.Tag.doc.name Then
                 Dim T As New ToolstripButtonWithCloseButton
-                T = New ToolstripButtonWithCloseButton
                 T.AutoToolTip = False
                 AddHandler T.MouseEnter, AddressOf Tbn_MouseEnter
                 AddHandler T.MouseUp, AddressOf Tbn_MouseUp

@@ -132,7 +132,7 @@ Partial Public Class DocumentsTabPanel
         If ShowMenuAni Then
             ' Any earlier animation timer is disposed first, so only one animation drives the
             ' menu.
-            Try : Call AniTimer.Dispose() : Catch ex As Exception
+            Try : AniTimer.Dispose() : Catch ex As Exception
 
             End Try
             SysDwg.Opacity = 0.1
@@ -140,7 +140,7 @@ Partial Public Class DocumentsTabPanel
             AniTimer.Interval = 20
             AddHandler AniTimer.Tick, AddressOf SysDwgFade_Tick
             AniStep = 0
-            Call AniTimer.Start()
+            AniTimer.Start()
         Else
             SysDwg.Opacity = 1
         End If

@@ -116,7 +116,6 @@ Partial Public Class DocumentsTabPanel
 
     Private Sub PasteToTicks_Click(sender As Object, e As EventArgs) Handles PasteToSTicks.Click
         If MenuTbn.Choosed = False Then
-            Dim ddt As ToolstripButtonWithCloseButton = MenuTbn
             Dim docnameA$ = MenuTbn.Tag.doc.name
             ' Favourites are values under WorkGroupStick, and each value holds one full drawing
             ' name.
