@@ -154,11 +154,11 @@ Public Class ExtraEditerForm
         Dim Reg As RegistryKey = ExtraKey()
         Dim Names As New List(Of String)(Reg.GetValueNames)
         ' 新值名为"Extra"加三位序号，取第一个未用的，如"Extra003"。
-        Dim rr% = 0
-        Do While Names.Exists(Function(S) String.Compare(S, "Extra" & Format(rr%, "000"), True) = 0)
-            rr% += 1
+        Dim Seq As Integer = 0
+        Do While Names.Exists(Function(S) String.Compare(S, "Extra" & Format(Seq, "000"), True) = 0)
+            Seq += 1
         Loop
-        Dim N As String = "Extra" & Format(rr%, "000")
+        Dim N As String = "Extra" & Format(Seq, "000")
         Reg.SetValue(N, V)
         Reg.Close()
         LoadList()
