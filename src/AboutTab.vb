@@ -265,13 +265,13 @@ Public Class AboutTab
     Private Sub ColorApply_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ColorApply.Click
         Dim S() As String = ThemeColor.Text.Split(",")
         Dim B() As String = BackClr.Text.Split(",")
-        Dim TH(3) As Single, coor As Color
+        Dim TH(3) As Single, Clr As Color
         ' Converted as DocumentsTabPanel_Load converts THEME and BACKCLR, so what is kept loads again.
         Try
             For i As Integer = 0 To 3
                 TH(i) = CSng(S(i))
             Next
-            coor = Color.FromArgb(CInt(B(0)), CInt(B(1)), CInt(B(2)))
+            Clr = Color.FromArgb(CInt(B(0)), CInt(B(1)), CInt(B(2)))
         Catch ex As Exception
             MsgBox("主题色为四个、背景色为三个（0~255）以英文逗号分隔的数字。", MsgBoxStyle.Information, "颜色")
             Exit Sub
@@ -279,15 +279,15 @@ Public Class AboutTab
         Com.C_R = TH(0) : Com.C_G = TH(1) : Com.C_B = TH(2) : Com.C_W = TH(3)
         ' Same formats as Ining.
         SaveSet("THEME", Com.C_R & "," & Com.C_G & "," & Com.C_B & "," & Com.C_W)
-        SaveSet("BACKCLR", coor.R & "," & coor.G & "," & coor.B)
+        SaveSet("BACKCLR", Clr.R & "," & Clr.G & "," & Clr.B)
         ' Applied as DocumentsTabPanel_Load applies BACKCLR.
         With Com.TP
-            .TableLayoutPanel1.BackColor = coor
-            .DocsPanels.BackColor = coor
-            .MenuBa.BackColor = coor
-            .ExtraCMD.BackColor = coor
+            .TableLayoutPanel1.BackColor = Clr
+            .DocsPanels.BackColor = Clr
+            .MenuBa.BackColor = Clr
+            .ExtraCMD.BackColor = Clr
         End With
-        Com.BBclr = coor
+        Com.BBclr = Clr
     End Sub
 
     Private Sub CloseMe_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CloseMe.Click
