@@ -423,12 +423,12 @@ Partial Public Class DocumentsTabPanel
         Dim BC As String = CStr(ReG.GetValue("BACKCLR", ""))
         If BC <> "" Then
             Dim CL() As String = BC.Split(",")
-            Dim coor As Color = Color.FromArgb(CInt(CL(0)), CInt(CL(1)), CInt(CL(2)))
-            TableLayoutPanel1.BackColor = coor
-            DocsPanels.BackColor = coor
-            MenuBa.BackColor = coor
-            ExtraCMD.BackColor = coor
-            Com.BBclr = coor
+            Dim Clr As Color = Color.FromArgb(CInt(CL(0)), CInt(CL(1)), CInt(CL(2)))
+            TableLayoutPanel1.BackColor = Clr
+            DocsPanels.BackColor = Clr
+            MenuBa.BackColor = Clr
+            ExtraCMD.BackColor = Clr
+            Com.BBclr = Clr
         End If
         ' 收藏夹（FavGroup、PasteToTicks）只打开WorkGroupStick，由此创建
         ReG.CreateSubKey("WorkGroupStick").Close()
@@ -515,16 +515,16 @@ Partial Public Class DocumentsTabPanel
         Dim G As Graphics = Graphics.FromImage(bp)
         Dim B As New System.Drawing.Size(1, 1)
         G.CopyFromScreen(P.X, P.Y + Me.Height + 3, 0, 0, B, CopyPixelOperation.SourceCopy)
-        Dim coor As Color = bp.GetPixel(0, 0)
-        TableLayoutPanel1.BackColor = coor
-        DocsPanels.BackColor = coor
-        MenuBa.BackColor = coor
-        ExtraCMD.BackColor = coor
-        Com.BBclr = coor
+        Dim Clr As Color = bp.GetPixel(0, 0)
+        TableLayoutPanel1.BackColor = Clr
+        DocsPanels.BackColor = Clr
+        MenuBa.BackColor = Clr
+        ExtraCMD.BackColor = Clr
+        Com.BBclr = Clr
         G.Dispose()
         bp.Dispose()
         ' The color is stored as "R,G,B", for example "240,240,240".
-        ReG.SetValue("BACKCLR", coor.R & "," & coor.G & "," & coor.B)
+        ReG.SetValue("BACKCLR", Clr.R & "," & Clr.G & "," & Clr.B)
 
         ReG.Close()
         ' The bars stay disabled until the settings have been written and the background color is
