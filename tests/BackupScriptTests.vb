@@ -2,7 +2,7 @@ Imports Autodesk.AutoCAD
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 
-''' <summary>Jobs 10 and 12: the backup manager and the instant-script palette.</summary>
+''' <summary>The backup manager and the instant-script palette.</summary>
 <Collection("AutoCAD")>
 Public Class BackupScriptTests
 

@@ -3,7 +3,7 @@ Imports AutoCAD_DuoTab
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' Job 20, base mode. A load with BASEST = 1 needs an AutoCAD of its own: a second stand-in is
+''' Base mode. A load with BASEST = 1 needs an AutoCAD of its own: a second stand-in is
 ''' started with a fresh HOME that holds the session's settings plus BASEST, runs a /b script and
 ''' reports the strip through TABSNOW (this assembly, loaded with /ld) on its standard output.
 ''' </summary>

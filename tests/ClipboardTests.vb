@@ -3,7 +3,7 @@ Imports Autodesk.AutoCAD
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 
-''' <summary>Job 15: the clipboard palette (CLIPBOARD, the main menu's 剪贴板) and its saved selection sets.</summary>
+''' <summary>The clipboard palette (CLIPBOARD, the main menu's 剪贴板) and its saved selection sets.</summary>
 <Collection("AutoCAD")>
 Public Class ClipboardTests
     Implements IDisposable

@@ -1,7 +1,7 @@
 Imports Autodesk.AutoCAD
 Imports AutoCAD_DuoTab
 
-''' <summary>Jobs 9 and 11: the extra command editor and the extra add-in manager, as the main menu and the strip open them.</summary>
+''' <summary>The extra command editor and the extra add-in manager, as the main menu and the strip open them.</summary>
 <Collection("AutoCAD")>
 Public Class ExtraDllTests
 

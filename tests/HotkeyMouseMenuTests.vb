@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 
-''' <summary>Jobs 13 and 14: the mouse menu and its settings, the hotkeys of the keyboard hook.</summary>
+''' <summary>The mouse menu and its settings, the hotkeys of the keyboard hook.</summary>
 <Collection("AutoCAD")>
 Public Class HotkeyMouseMenuTests
 

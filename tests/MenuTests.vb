@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 Imports WinForms = System.Windows.Forms
 
-''' <summary>Jobs 6, 7 and 9: the tab menu, the main menu and the extra command buttons.</summary>
+''' <summary>The tab menu, the main menu and the extra command buttons.</summary>
 <Collection("AutoCAD")>
 Public Class MenuTests
     Private Const Hidden As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic

@@ -20,7 +20,7 @@ Public Module Session
     Public ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath, "duotab-" & Process.GetCurrentProcess.Id, "D:", "plans")
     Public ReadOnly Messages As New List(Of String)
     Public Answer As MsgBoxResult = MsgBoxResult.Yes
-    ''' <summary>What the strip looked like right after the first load (job 2).</summary>
+    ''' <summary>What the strip looked like right after the first load (the first run).</summary>
     Public BarsEnabledAtFirstLoad As Boolean = True
     Public SplashText As String
     Private UiThread As Thread

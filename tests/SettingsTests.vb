@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 
-''' <summary>Jobs 16, 17 and the uninstall branch of 19: AboutTab (settings, theme, About) and ProFileSet (profiles, uninstall).</summary>
+''' <summary>AboutTab (settings, theme, About) and ProFileSet (profiles, uninstall), and the uninstall branch of quitting.</summary>
 <Collection("AutoCAD")>
 Public Class SettingsTests
 

@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 
-''' <summary>Jobs 1, 2, 3, 18, 19 and 21: load, first run, tabs following the drawings, AutoSweeper, quit, update notice.</summary>
+''' <summary>Load, first run, tabs following the drawings, AutoSweeper, quit, update notice.</summary>
 <Collection("AutoCAD")>
 Public Class StartTests
 

@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports AutoCAD_DuoTab
 Imports Mb = System.Windows.Forms.MouseButtons
 
-''' <summary>Jobs 4, 5 and 8: the tabs' mouse work, the strip's buttons and the favourites.</summary>
+''' <summary>The tabs' mouse work, the strip's buttons and the favourites.</summary>
 <Collection("AutoCAD")>
 Public Class TabStripTests
     Const Flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
@@ -98,7 +98,7 @@ Public Class TabStripTests
     End Function
 
     <Fact>
-    Public Sub Job4_TabMouseWork()
+    Public Sub TabMouseWork()
         Dim a = Dwg("a.dwg"), b = Dwg("t1.dwg"), c = Dwg("t2.dwg")
         Only(a, b, c)
         LeftClick(TabOf(a))
@@ -156,7 +156,7 @@ Public Class TabStripTests
     End Sub
 
     <Fact>
-    Public Sub Job5_AddArea_ClipboardDrawings_LongPressReopens()
+    Public Sub AddArea_ClipboardDrawings_LongPressReopens()
         Dim a = Dwg("a.dwg"), c = Dwg("t1.dwg"), txt = IO.Path.Combine(Dir, "notes.txt")
         Only(a)
         Dim strip = Ui(Function() Com.TP.DocsPanels), menu = Ui(Function() Com.TP.SysDwg)
@@ -191,7 +191,7 @@ Public Class TabStripTests
     End Sub
 
     <Fact>
-    Public Sub Job8_Favourites()
+    Public Sub Favourites()
         Dim a = Dwg("a.dwg"), b = Dwg("t1.dwg"), gone = Dwg("gone.dwg")
         Only(a, b, gone)
         ' The panel's Load makes the key that pinning and the favourites open.
