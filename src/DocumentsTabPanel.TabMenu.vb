@@ -120,12 +120,12 @@ Partial Public Class DocumentsTabPanel
             ' Favourites are values under WorkGroupStick, and each value holds one full drawing
             ' name.
             Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
-            Dim TarBs$() = DocsReg.GetValueNames
-            Dim WgsN% = TarBs.Length
+            Dim ValueNames$() = DocsReg.GetValueNames
+            Dim WgsN% = ValueNames.Length
             For rr As Short = 0 To WgsN% - 1
                 ' A drawing that is already pinned is not written again. The code goes straight to
                 ' the animation and message.
-                If docnameA = DocsReg.GetValue(TarBs(rr)) Then DocsReg.Close() : GoTo ShowPinned
+                If docnameA = DocsReg.GetValue(ValueNames(rr)) Then DocsReg.Close() : GoTo ShowPinned
             Next rr
             ' The value name is "Stick" plus the current value count in three digits. With 4
             ' existing values, the new name is "Stick004".
@@ -146,10 +146,10 @@ Partial Public Class DocumentsTabPanel
                 If CStr(ddt.Tag.doc.name).Contains(":") Then
                     Dim docnameA$ = ddt.Tag.doc.name
                     Dim DocsReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\WorkGroupStick", True)
-                    Dim TarBs$() = DocsReg.GetValueNames
-                    Dim WgsN% = TarBs.Length
+                    Dim ValueNames$() = DocsReg.GetValueNames
+                    Dim WgsN% = ValueNames.Length
                     For yy As Short = 0 To WgsN% - 1
-                        If docnameA = DocsReg.GetValue(TarBs(yy)) Then DocsReg.Close() : GoTo NextChosen
+                        If docnameA = DocsReg.GetValue(ValueNames(yy)) Then DocsReg.Close() : GoTo NextChosen
                     Next yy
                     DocsReg.SetValue("Stick" & Format((WgsN%), "000"), docnameA)
                     DocsReg.Close()
@@ -182,9 +182,9 @@ ShowPinned:
     Private Sub OpenInNewProcess_Click(sender As Object, e As EventArgs) Handles OpenInNewProcess.Click
         Dim DOC As Document = MenuTbn.Tag.doc
         Dim NA$ = DOC.Name
-        Dim TA_k As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll", True)
+        Dim AppReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll", True)
         ' A setting of "1" saves without asking and skips the prompt.
-        If TA_k.GetValue("SaveOrNotInNewProcess") = "1" Then
+        If AppReg.GetValue("SaveOrNotInNewProcess") = "1" Then
             ' The backup is taken before CloseAndSave overwrites the file.
             If SaveBak Then SaveABak(NA$)
             DOC.CloseAndSave(NA$)
@@ -199,16 +199,16 @@ ShowPinned:
             Case MsgBoxResult.No
                 DOC.CloseAndDiscard()
             Case MsgBoxResult.Cancel
-                TA_k.Close()
+                AppReg.Close()
                 Exit Sub
         End Select
 ' This point is reached only after the drawing has been closed in this session, either saved or
 ' discarded.
 CrePro:
-        TA_k.Close()
-        TA_k = My.Computer.Registry.LocalMachine.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey)
-        Dim pp$ = TA_k.GetValue("AcadLocation") & "\acad.exe"
-        TA_k.Close()
+        AppReg.Close()
+        AppReg = My.Computer.Registry.LocalMachine.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey)
+        Dim pp$ = AppReg.GetValue("AcadLocation") & "\acad.exe"
+        AppReg.Close()
         ' The name is quoted so a path with spaces reaches acad.exe as one argument.
         Shell(pp$ & " """ & NA$ & """", AppWinStyle.NormalFocus)
     End Sub
@@ -270,33 +270,33 @@ CrePro:
 
 
     Friend Sub LoadExtraButton()
-        Dim DLLINFO() As String
-        Dim LLOC As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\ExtraB", True)
+        Dim ExtraFields() As String
+        Dim ExtraReg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll\ExtraB", True)
         ' On first run the ExtraB key is created and the strip stays hidden.
-        If LLOC Is Nothing Then
+        If ExtraReg Is Nothing Then
             My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey & "\Applications\AutoCAD Duotab.dll", True).CreateSubKey("ExtraB")
             ExtraCMD.Visible = False
             Exit Sub
         Else
-            Dim TarBs$() = LLOC.GetValueNames
-            For rr% = 0 To TarBs.Length - 1
-                DLLINFO = CStr(LLOC.GetValue(TarBs(rr%))).Split("|")
+            Dim ValueNames$() = ExtraReg.GetValueNames
+            For rr% = 0 To ValueNames.Length - 1
+                ExtraFields = CStr(ExtraReg.GetValue(ValueNames(rr%))).Split("|")
                 ' Each value must split on "|" into exactly five fields. Values with any other
                 ' count are skipped.
-                If DLLINFO.Length = 5 Then
+                If ExtraFields.Length = 5 Then
                     Try
                         ' Field 1 must convert to Short. Any failure while building a button skips
                         ' only that entry.
-                        Dim ExtB As New Com.ExtraButtonInfo(DLLINFO(0), CShort(DLLINFO(1)), DLLINFO(2), DLLINFO(3), DLLINFO(4))
+                        Dim ExtB As New Com.ExtraButtonInfo(ExtraFields(0), CShort(ExtraFields(1)), ExtraFields(2), ExtraFields(3), ExtraFields(4))
                         Dim TT As New ToolStripButton
                         TT.DisplayStyle = ToolStripItemDisplayStyle.Image
                         TT.Image = My.Resources.Default_Button
                         TT.ImageScaling = ToolStripItemImageScaling.SizeToFit
                         TT.Margin = New Padding(0)
-                        TT.ToolTipText = DLLINFO(4)
+                        TT.ToolTipText = ExtraFields(4)
                         ' Field 3 is an image path. If loading it fails, the default button image
                         ' is kept.
-                        Try : TT.Image = System.Drawing.Image.FromFile(DLLINFO(3)) : Catch ex As Exception : End Try
+                        Try : TT.Image = System.Drawing.Image.FromFile(ExtraFields(3)) : Catch ex As Exception : End Try
                         TT.Tag = ExtB
                         AddHandler TT.Click, AddressOf ExtraButton_Click
                         ExtraCMD.Items.Add(TT)
@@ -307,7 +307,7 @@ CrePro:
                 End If
             Next rr%
         End If
-        LLOC.Close()
+        ExtraReg.Close()
         ' Count is used as a Boolean, so any nonzero count shows the strip.
         If ExtraCMD.Items.Count Then
             ExtraCMD.Visible = True
