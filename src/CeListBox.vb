@@ -33,16 +33,16 @@ Public Class CeListBox
         Dim idx As Integer = SelectedIndex
         If idx = -1 Then Exit Sub
 
-        Dim obj As String = ""
+        Dim itemText As String = ""
         ' Without a DisplayMember, the item must convert to String. Otherwise the property is
         ' matched by exact name, and if none matches the row text stays empty.
         If DisplayMember = "" Then
-            obj = Items(idx)
+            itemText = Items(idx)
         Else
             Dim PIs As PropertyInfo() = Items(idx).GetType.GetProperties()
             For Each PI As PropertyInfo In PIs
                 If PI.Name = DisplayMember Then
-                    obj = PI.GetValue(Items(idx), Nothing)
+                    itemText = PI.GetValue(Items(idx), Nothing)
                 End If
             Next
         End If
@@ -62,21 +62,21 @@ Public Class CeListBox
             g2.DrawImage(My.Resources.CCBm0, area.X + 3, area.Y + 1, area.Width - 3, area.Height - 2)
             g2.DrawImage(My.Resources.CCBr0, area.X + area.Width - 3, area.Y + 1, 3, area.Height - 2)
         End If
-        g2.DrawString(obj, Font, Brushes.Black, area.Left + 1, area.Top + 1)
+        g2.DrawString(itemText, Font, Brushes.Black, area.Left + 1, area.Top + 1)
         g2.Dispose()
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
         ' An index of -1 or a failed cast skips the whole row silently.
         Try
-            Dim obj As String = ""
+            Dim itemText As String = ""
             If DisplayMember = "" Then
-                obj = Items(e.Index)
+                itemText = Items(e.Index)
             Else
                 Dim PIs As PropertyInfo() = Items(e.Index).GetType.GetProperties()
                 For Each PI As PropertyInfo In PIs
                     If PI.Name = DisplayMember Then
-                        obj = PI.GetValue(Items(e.Index), Nothing)
+                        itemText = PI.GetValue(Items(e.Index), Nothing)
                     End If
                 Next
             End If
@@ -97,7 +97,7 @@ Public Class CeListBox
             Else
                 e.DrawBackground()
             End If
-            g.DrawString(obj, Font, Brushes.Black, e.Bounds.Left + 1, e.Bounds.Top + 1)
+            g.DrawString(itemText, Font, Brushes.Black, e.Bounds.Left + 1, e.Bounds.Top + 1)
         Catch ex As Exception
         End Try
     End Sub
