@@ -21,7 +21,7 @@ Public Class CeCheckButton
         Set(ByVal value As Boolean)
             ' The value is compared first, so assigning the current value neither repaints nor
             ' raises CheckedChanged.
-            If CBool(Checked) <> value Then
+            If Checked <> value Then
                 Checked1 = value
                 ' The repaint comes before the event, so handlers run after the new state is
                 ' already on screen.
