@@ -32,7 +32,7 @@ Public Class CeComboBox
 
         ' e.State is a flag set, and an odd value means the Selected bit (1) is set. For example,
         ' Selected plus Focus is 17, and 17 Mod 2 = 1.
-        If (e.State Mod 2) = 1 Then
+        If (e.State Mod 2) = DrawItemState.Selected Then
             ' Three-slice skin: a 3px left cap, a stretched middle and a 3px right cap. With a
             ' width of 100, the middle spans x 3 to 96 and the right cap starts at 97.
             g.DrawImage(My.Resources.CCBl, e.Bounds.X, e.Bounds.Y, 3, e.Bounds.Height)

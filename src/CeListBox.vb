@@ -84,7 +84,7 @@ Public Class CeListBox
             MyBase.OnDrawItem(e)
             Dim g As Graphics = e.Graphics
 
-            If (e.State Mod 2) = 1 Then
+            If (e.State Mod 2) = DrawItemState.Selected Then
                 If Not Force AndAlso (Not Focused OrElse Not Enabled) Then
                     g.DrawImage(My.Resources.L2, e.Bounds.X, e.Bounds.Y + 1, 2, e.Bounds.Height - 2)
                     g.DrawImage(My.Resources.M2, e.Bounds.X + 2, e.Bounds.Y + 1, e.Bounds.Width - 2, e.Bounds.Height - 2)
