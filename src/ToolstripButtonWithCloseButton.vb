@@ -2,7 +2,7 @@ Public Class ToolstripButtonWithCloseButton
     Inherits ToolStripButton
 #Region "字段定义"
     Private Ts As Threading.Thread
-    Dim IB, IC, ShowAni As Boolean
+    Dim MouseHeld, InCloseBox, ShowAni As Boolean
     Dim WW As Double
     Public HTextS As String
 
@@ -13,14 +13,14 @@ Public Class ToolstripButtonWithCloseButton
 #Region "属性定义"
     ReadOnly Property InCloseRegionA As Boolean
         Get
-            Return IC
+            Return InCloseBox
         End Get
 
     End Property
 
     ReadOnly Property InCloseRegionB As Boolean
         Get
-            Return IB
+            Return MouseHeld
         End Get
 
     End Property
@@ -209,12 +209,12 @@ Public Class ToolstripButtonWithCloseButton
     End Property
 
     ''' <summary>
-    ''' Runs on a background thread, redrawing the CloseB(2) image while IB stays True. Any
+    ''' Runs on a background thread, redrawing the CloseB(2) image while MouseHeld stays True. Any
     ''' exception ends the loop silently.
     ''' </summary>
     Private Sub Drawme()
         Try
-            Do While IB
+            Do While MouseHeld
 
                 Using g As System.Drawing.Graphics = Me.GetCurrentParent.CreateGraphics
 
@@ -233,7 +233,7 @@ Public Class ToolstripButtonWithCloseButton
             Exit Sub
         Else
             If IsInCloseRegion(e.Location) Then
-                IB = True
+                MouseHeld = True
                 Try
                     Ts = New System.Threading.Thread(AddressOf Drawme)
                     Ts.IsBackground = True
@@ -242,13 +242,13 @@ Public Class ToolstripButtonWithCloseButton
                 Catch ex As Exception
 
                 End Try
-                IC = True
+                InCloseBox = True
 
             Else
-                ' IB means the mouse is pressed anywhere on the button; the drawing thread starts
+                ' MouseHeld means the mouse is pressed anywhere on the button; the drawing thread starts
                 ' only for presses inside the close box.
-                IB = True
-                IC = False
+                MouseHeld = True
+                InCloseBox = False
             End If
         End If
     End Sub
@@ -261,14 +261,14 @@ Public Class ToolstripButtonWithCloseButton
             Dim g As System.Drawing.Graphics = Me.GetCurrentParent.CreateGraphics
             If IsInCloseRegion(e.Location) Then
                 g.DrawImage(Com.CloseB(1), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
-                IC = True
+                InCloseBox = True
             Else
                 g.DrawImage(Com.CloseB(0), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
-                IC = False
+                InCloseBox = False
             End If
             g.Dispose()
-            ' Clearing IB stops the Drawme loop even if Abort fails.
-            IB = False
+            ' Clearing MouseHeld stops the Drawme loop even if Abort fails.
+            MouseHeld = False
             Try
                 Ts.Abort()
             Catch ex As Exception
@@ -288,11 +288,11 @@ Public Class ToolstripButtonWithCloseButton
 
             If IsInCloseRegion(e.Location) Then
                 g.DrawImage(Com.CloseB(1), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
-                IC = True
+                InCloseBox = True
 
             Else
                 g.DrawImage(Com.CloseB(0), Me.Bounds.Left + Me.Width - 15, Me.Bounds.Top + 1, 14, 14)
-                IC = False
+                InCloseBox = False
             End If
             g.Dispose()
         End If
@@ -320,8 +320,8 @@ Public Class ToolstripButtonWithCloseButton
         Else
 
 
-            IC = False
-            IB = False
+            InCloseBox = False
+            MouseHeld = False
             Try
                 Ts.Abort()
             Catch ex As Exception
