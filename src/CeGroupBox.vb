@@ -5,7 +5,7 @@ Public Class CeGroupBox
     Inherits GroupBox
 
     Private textL As Size
-    Private T As Int16
+    Private FrameTop As Int16
 
 
     Public Sub New()
@@ -26,12 +26,12 @@ Public Class CeGroupBox
         ' The path starts at x 4, runs left, down, right and up, then stops at the caption's right
         ' edge. With a 40px-wide caption, the gap runs from x 4 to 46.
         Dim lineP(5) As PointF
-        lineP(0) = CType(New Point(4, T), PointF)
-        lineP(1) = CType(New Point(0, T), PointF)
+        lineP(0) = CType(New Point(4, FrameTop), PointF)
+        lineP(1) = CType(New Point(0, FrameTop), PointF)
         lineP(2) = CType(New Point(0, Height - 2), PointF)
         lineP(3) = CType(New Point(Width - 1, Height - 2), PointF)
-        lineP(4) = CType(New Point(Width - 1, T), PointF)
-        lineP(5) = CType(New Point(6 + textL.Width, T), PointF)
+        lineP(4) = CType(New Point(Width - 1, FrameTop), PointF)
+        lineP(5) = CType(New Point(6 + textL.Width, FrameTop), PointF)
 
         If Me.Enabled Then
             Using P As New Pen(CCs), B As New SolidBrush(Me.ForeColor)
@@ -58,15 +58,15 @@ Public Class CeGroupBox
 
 
     ''' <summary>
-    ''' Caption size and frame top are recomputed only here. Until Text is set, T is 0 and the top
+    ''' Caption size and frame top are recomputed only here. Until Text is set, FrameTop is 0 and the top
     ''' line sits at y 0.
     ''' </summary>
     Private Sub CeGroupBox_TextChanged(sender As Object, e As EventArgs) Handles Me.TextChanged
         Using G As Graphics = Me.CreateGraphics
             textL = G.MeasureString(Me.Text, Me.Font).ToSize
         End Using
-        ' A caption 14px high gives T = 7 + 1 = 8.
-        T = CType(CInt(textL.Height / 2) + 1, Int16)
+        ' A caption 14px high gives FrameTop = 7 + 1 = 8.
+        FrameTop = CType(CInt(textL.Height / 2) + 1, Int16)
     End Sub
 
 
