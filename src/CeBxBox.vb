@@ -299,8 +299,8 @@ Public Class TitleLabel
 
     Private Sub ColorTextBox_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.TextChanged
 
-        Dim temp As Int64
-        Dim templine As Int64
+        Dim caretLine As Int64
+        Dim caretIndex As Int64
         Dim tempSe As Int32
 
         tempSe = Me.SelectionStart
@@ -311,16 +311,16 @@ Public Class TitleLabel
             Exit Sub
         End If
         BeginUpdate()
-         templine = sender.SelectionStart
+         caretIndex = sender.SelectionStart
 
-        temp = sender.GetLineFromCharIndex(templine)
+        caretLine = sender.GetLineFromCharIndex(caretIndex)
 
         ' After Enter the caret is already on the new line, so the line that was just split is
         ' recoloured as well.
         If NeedPreClo Then
-            ColoredLine(temp - 1, tempSe)
+            ColoredLine(caretLine - 1, tempSe)
         End If
-        ColoredLine(temp, tempSe)
+        ColoredLine(caretLine, tempSe)
 
         EndUpdate()
 
