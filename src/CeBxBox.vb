@@ -553,8 +553,7 @@ Public Class TitleLabel
     Private Sub PasteCode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PasteCode.Click
         BeginUpdate()
         Dim tempL As Int64
-        Dim tempSSPOST As Int64 = SelectionStart()
-        tempL = Me.GetLineFromCharIndex(tempSSPOST)
+        tempL = Me.GetLineFromCharIndex(SelectionStart)
         Paste()
         Dim endL As Int32 = SelectionStart
         ' Lines run from the one before the paste point through the line after the caret.
