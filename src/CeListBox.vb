@@ -33,16 +33,16 @@ Public Class CeListBox
         Dim idx As Integer = SelectedIndex
         If idx = -1 Then Exit Sub
 
-        Dim obj As String = ""
+        Dim itemText As String = ""
         ' Without a DisplayMember, the item must convert to String. Otherwise the property is
         ' matched by exact name, and if none matches the row text stays empty.
         If DisplayMember = "" Then
-            obj = Items(idx)
+            itemText = Items(idx)
         Else
             Dim PIs As PropertyInfo() = Items(idx).GetType.GetProperties()
             For Each PI As PropertyInfo In PIs
                 If PI.Name = DisplayMember Then
-                    obj = PI.GetValue(Items(idx), Nothing)
+                    itemText = PI.GetValue(Items(idx), Nothing)
                 End If
             Next
         End If
@@ -62,21 +62,21 @@ Public Class CeListBox
             g2.DrawImage(My.Resources.CCBm0, area.X + 3, area.Y + 1, area.Width - 3, area.Height - 2)
             g2.DrawImage(My.Resources.CCBr0, area.X + area.Width - 3, area.Y + 1, 3, area.Height - 2)
         End If
-        g2.DrawString(obj, Font, Brushes.Black, area.Left + 1, area.Top + 1)
+        g2.DrawString(itemText, Font, Brushes.Black, area.Left + 1, area.Top + 1)
         g2.Dispose()
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
         ' An index of -1 or a failed cast skips the whole row silently.
         Try
-            Dim obj As String = ""
+            Dim itemText As String = ""
             If DisplayMember = "" Then
-                obj = Items(e.Index)
+                itemText = Items(e.Index)
             Else
                 Dim PIs As PropertyInfo() = Items(e.Index).GetType.GetProperties()
                 For Each PI As PropertyInfo In PIs
                     If PI.Name = DisplayMember Then
-                        obj = PI.GetValue(Items(e.Index), Nothing)
+                        itemText = PI.GetValue(Items(e.Index), Nothing)
                     End If
                 Next
             End If
@@ -84,7 +84,7 @@ Public Class CeListBox
             MyBase.OnDrawItem(e)
             Dim g As Graphics = e.Graphics
 
-            If (e.State Mod 2) = 1 Then
+            If (e.State Mod 2) = DrawItemState.Selected Then
                 If Not Force AndAlso (Not Focused OrElse Not Enabled) Then
                     g.DrawImage(My.Resources.L2, e.Bounds.X, e.Bounds.Y + 1, 2, e.Bounds.Height - 2)
                     g.DrawImage(My.Resources.M2, e.Bounds.X + 2, e.Bounds.Y + 1, e.Bounds.Width - 2, e.Bounds.Height - 2)
@@ -97,7 +97,7 @@ Public Class CeListBox
             Else
                 e.DrawBackground()
             End If
-            g.DrawString(obj, Font, Brushes.Black, e.Bounds.Left + 1, e.Bounds.Top + 1)
+            g.DrawString(itemText, Font, Brushes.Black, e.Bounds.Left + 1, e.Bounds.Top + 1)
         Catch ex As Exception
         End Try
     End Sub
