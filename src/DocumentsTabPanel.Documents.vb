@@ -363,7 +363,7 @@ Partial Public Class DocumentsTabPanel  '边缘面板
                     GetThum()
                     Dim Btn As ToolstripButtonWithCloseButton = sender
                     ' A press in the close area starts neither a drag nor a switch.
-                    If Btn.InCloseRegionA Then DragTbn = Nothing : Exit Sub
+                    If Btn.InCloseRegion Then DragTbn = Nothing : Exit Sub
                     TbnDownPoint = Control.MousePosition
 
                     ' Tabs in the overflow menu are not dragged.

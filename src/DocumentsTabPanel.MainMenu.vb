@@ -54,7 +54,7 @@ Partial Public Class DocumentsTabPanel
 
         ElseIf e.Button = MouseButtons.Left Then
 
-            If CType(sender, ToolstripButtonWithCloseButton).InCloseRegionA Then
+            If CType(sender, ToolstripButtonWithCloseButton).InCloseRegion Then
 
                 If sender.choosed = False Then
 

@@ -11,14 +11,14 @@ Public Class ToolstripButtonWithCloseButton
 #End Region
 
 #Region "属性定义"
-    ReadOnly Property InCloseRegionA As Boolean
+    ReadOnly Property InCloseRegion As Boolean
         Get
             Return InCloseBox
         End Get
 
     End Property
 
-    ReadOnly Property InCloseRegionB As Boolean
+    ReadOnly Property IsMouseHeld As Boolean
         Get
             Return MouseHeld
         End Get
