@@ -102,8 +102,8 @@ Module Com
     Public ZipPackaging As IO.Packaging.ZipPackage
 
     Public Enum HookType
-        WH_KEYBOARD_LL = 2
-        WH_KEYBOARD_PRESS = 13
+        WH_KEYBOARD = 2
+        WH_KEYBOARD_LL = 13
     End Enum
 
     Public HasRecPen As Boolean            '有无记忆笔
@@ -365,7 +365,7 @@ Module Com
         HookProc = New CallBack(AddressOf MyKeyboardProc)
         ' Hook id 2 with the current thread id and no module handle hooks this thread only. wParam
         ' is then the virtual-key code and lParam the keystroke flags read below.
-        hnexthookproc = SetWindowsHookEx(HookType.WH_KEYBOARD_LL, HookProc, _
+        hnexthookproc = SetWindowsHookEx(HookType.WH_KEYBOARD, HookProc, _
                                          CInt(System.IntPtr.Zero), _
                                          GetCurrentThreadId())
     End Sub
