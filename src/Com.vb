@@ -386,7 +386,7 @@ Module Com
                 Select Case Control.ModifierKeys
                     Case Keys.Control
                         Select Case wParam
-                            Case 38   'ctrl+up
+                            Case Keys.Up   'ctrl+up
                                 Try
                                     ' Ctrl+Up opens a new drawing from acadiso.dwt. A failure is
                                     ' ignored and the key is still swallowed.
@@ -403,7 +403,7 @@ Module Com
                             ' Ctrl+` toggles the menu bar and the extra command bar together. It
                             ' stores the choice as HideMenu 1 or 0 under the add-in's key in the
                             ' current user's AutoCAD profile.
-                            Case 192     'ctrl+`
+                            Case Keys.Oemtilde     'ctrl+`
                                 Dim reg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey + "\Applications\AutoCAD Duotab.dll", True)
                                 If TP.HideMenu Then
                                     reg.SetValue("HideMenu", 0)
@@ -422,7 +422,7 @@ Module Com
                         End Select
                     Case Keys.Shift
                         Select Case wParam
-                            Case 9    'shift+tab
+                            Case Keys.Tab    'shift+tab
                                 Try
                                     Dim IsorgBase As Boolean = False
                                     Dim acDocMgr As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
@@ -461,16 +461,16 @@ Module Com
                         Select Case wParam
                             ' Keys 1 to 9 (wParam 49 to 57) pick tabs 0 to 8. A missing tab throws
                             ' and is ignored, but the key is still swallowed.
-                            Case 49 To 57   'alt+num1~9
+                            Case Keys.D1 To Keys.D9   'alt+num1~9
                                 Try
-                                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(wParam - 49).Tag.doc
+                                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(wParam - Keys.D1).Tag.doc
                                 Catch ex As Exception
 
                                 End Try
 
                                 MyKeyboardProc = 1
                             ' Alt+0 picks the tenth tab, index 9.
-                            Case 48     'alt+num0
+                            Case Keys.D0     'alt+num0
                                 Try
                                     Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(9).Tag.doc
                                 Catch ex As Exception
@@ -503,7 +503,7 @@ Module Com
 
                                 End If
 
-                                If wParam = 192 Then
+                                If wParam = Keys.Oemtilde Then
                                     MouseMenuMod.UseMM = Not MouseMenuMod.UseMM
                                     Try
                                         Dim regUseMM As RegistryKey
