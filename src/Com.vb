@@ -425,7 +425,7 @@ Module Com
                             Case Keys.Tab    'shift+tab
                                 Try
                                     Dim IsorgBase As Boolean = False
-                                    Dim acDocMgr As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
+                                    Dim acDoc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
                                     Dim docObj As Object = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.AcadDocument
 
                                     Dim ls As Object = docObj.layouts
@@ -434,7 +434,7 @@ Module Com
                                     Dim i As Integer = docObj.ActiveLayout.TabOrder
                                     ' Switching layouts from a hook, outside any command, needs
                                     ' the document locked.
-                                    Using docLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = acDocMgr.LockDocument
+                                    Using docLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = acDoc.LockDocument
                                         ' TabOrder counts Model as 0, so LayoutCount - 1 is the
                                         ' last layout and Shift+Tab wraps to Model. Otherwise it
                                         ' moves to the layout whose TabOrder is one higher.
