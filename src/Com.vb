@@ -187,8 +187,7 @@ Module Com
         ' Icon.FromHandle does not take ownership of the handle, so ExtractIconEx's handle is
         ' released with DestroyIcon.
         DestroyIcon(fileHandle)
-        Dim btp As Image = ico.ToBitmap()
-        TP.FileIcon.Images.Add(FileType, btp)
+        TP.FileIcon.Images.Add(FileType, ico.ToBitmap())
     End Sub
 
     ''' <summary>
@@ -309,8 +308,7 @@ Module Com
                     My.Computer.FileSystem.DeleteFile(tmpFileName)
                 End If
                 My.Computer.Network.DownloadFile("http://www.updates.example/update/Duotab.txt", tmpFileName)
-                Dim objEncoding As System.Text.Encoding = System.Text.Encoding.ASCII
-                Dim strContent As String = My.Computer.FileSystem.ReadAllText(tmpFileName, objEncoding)
+                Dim strContent As String = My.Computer.FileSystem.ReadAllText(tmpFileName, System.Text.Encoding.ASCII)
                 Dim SL As String()
                 Dim SLNUm As Short = My.Application.Info.Version.ToString.Replace(".", "")
                 ' The text is read as "version,notes", both kept in NewVersion. Both versions need
