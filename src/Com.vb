@@ -310,11 +310,11 @@ Module Com
                 My.Computer.Network.DownloadFile("http://www.updates.example/update/Duotab.txt", tmpFileName)
                 Dim strContent As String = My.Computer.FileSystem.ReadAllText(tmpFileName, System.Text.Encoding.ASCII)
                 Dim SL As String()
-                Dim SLNUm As Short = My.Application.Info.Version.ToString.Replace(".", "")
+                Dim CurVerNum As Short = My.Application.Info.Version.ToString.Replace(".", "")
                 ' The text is read as "version,notes", both kept in NewVersion. Both versions need
                 ' the same number of digits for the number comparison to order them.
                 SL = strContent.Split(",")
-                If CShort(SL(0).Replace(".", "")) > SLNUm Then
+                If CShort(SL(0).Replace(".", "")) > CurVerNum Then
                     FindNewVersion = True
                     NewVersion(0) = SL(0)
                     NewVersion(1) = SL(1)
