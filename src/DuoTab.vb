@@ -11,10 +11,10 @@ Public Class DuoTab
     ''' AutoCAD版本信息
     ''' </summary>
     ''' <remarks></remarks>
-    Private VV As Single = CSng(Application.Version.Major & "." & Application.Version.Minor)
+    Private AcadVer As Single = CSng(Application.Version.Major & "." & Application.Version.Minor)
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
-        If VV < 17.2 Then
+        If AcadVer < 17.2 Then
             MsgBox("抱歉，该程序仅支持AutoCAD2009及以上版本。", MsgBoxStyle.Information, "较低的AutoCAD版本")
             Exit Sub
         End If
@@ -37,7 +37,7 @@ Public Class DuoTab
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
-        If VV >= 17.2 Then
+        If AcadVer >= 17.2 Then
             Call DocTabPanelSub()
         End If
     End Sub
