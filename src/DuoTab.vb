@@ -84,7 +84,7 @@ Public Class DuoTab
         '退出Auto，值得注意的是，vs的调试中经常出现Autocad不正常退出，而绕过这个事件
         AddHandler Application.QuitWillStart, AddressOf AppQuit
 
-        Dim db As Document = Application.DocumentManager.MdiActiveDocument
+        Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim ds() As Document = Nothing
 
         ' The array is sized to the exact document count before CopyTo fills it from index 0.
@@ -126,7 +126,7 @@ Public Class DuoTab
             Else
                 Com.DTP.Visible = True
             End If
-            Com.TP.IniDocs(ds, db)
+            Com.TP.IniDocs(ds, doc)
         Else
             ' If the palette already exists, a repeated call only toggles its visibility.
             Com.DTP.Visible = Not Com.DTP.Visible
