@@ -304,14 +304,14 @@ Public Class DuoTab
             CommonUse.ClipBoardPanel.MinimumSize = New System.Drawing.Size(200, 20)
             ' These handlers are added only when the palette is first created, so repeated
             ' CLIPBOARD commands do not add them again.
-            AddHandler Application.DocumentManager.DocumentCreated, AddressOf docColDocAct
-            AddHandler Application.DocumentManager.DocumentDestroyed, AddressOf docColDocAct2
+            AddHandler Application.DocumentManager.DocumentCreated, AddressOf docColDocCreated
+            AddHandler Application.DocumentManager.DocumentDestroyed, AddressOf docColDocDestroyed
             CommonUse.ClipBoardPanel.Visible = True
         Else
             CommonUse.ClipBoardPanel.Visible = True
         End If
     End Sub
-    Public Sub docColDocAct(ByVal senderObj As Object, ByVal docColDocActEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentCollectionEventArgs)
+    Public Sub docColDocCreated(ByVal senderObj As Object, ByVal docColDocCreatedEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentCollectionEventArgs)
         ' On create with one document, the visibility saved when a drawing was destroyed is
         ' restored.
         If Application.DocumentManager.Count = 1 Then
@@ -319,7 +319,7 @@ Public Class DuoTab
             CommonUse.PreVi = CommonUse.ClipBoardPanel.Visible
         End If
     End Sub
-    Public Sub docColDocAct2(ByVal senderObj As Object, ByVal docColDocActEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentDestroyedEventArgs)
+    Public Sub docColDocDestroyed(ByVal senderObj As Object, ByVal docColDocDestroyedEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentDestroyedEventArgs)
         ' On destroy with a count of 1, the visibility is saved before the palette is hidden.
         If Application.DocumentManager.Count = 1 Then
             CommonUse.PreVi = CommonUse.ClipBoardPanel.Visible
