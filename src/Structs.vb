@@ -18,7 +18,7 @@ Public Structure RECT
 End Structure
 
 <StructLayout(LayoutKind.Sequential)> _
-Public Structure PWINDOWPOS
+Public Structure WINDOWPOS
     Public hwnd As System.IntPtr
     Public hwndInsertAfter As IntPtr
     Public x As Integer
@@ -35,7 +35,7 @@ Public Structure NCCALCSIZE_PARAMS
     ''' </summary>
     <MarshalAs(UnmanagedType.ByValArray, SizeConst:=3)> _
     Public rgrc() As RECT
-    ' The native field is a pointer to a PWINDOWPOS structure.
+    ' The native field is a pointer to a WINDOWPOS structure.
     Public lppos As IntPtr
 End Structure
 
