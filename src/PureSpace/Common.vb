@@ -66,9 +66,9 @@ Friend Class Common
                 ' procedure sees it.
                 Case &H83
                     If wParam <> IntPtr.Zero Then
-                        Dim o As Structs.NCCALCSIZE_PARAMS = CType(Marshal.PtrToStructure(lParam, GetType(Structs.NCCALCSIZE_PARAMS)), Structs.NCCALCSIZE_PARAMS)
-                        o.rgrc(0).Top += Com.PureN.Height - 2
-                        Marshal.StructureToPtr(o, lParam, True)
+                        Dim ncParams As Structs.NCCALCSIZE_PARAMS = CType(Marshal.PtrToStructure(lParam, GetType(Structs.NCCALCSIZE_PARAMS)), Structs.NCCALCSIZE_PARAMS)
+                        ncParams.rgrc(0).Top += Com.PureN.Height - 2
+                        Marshal.StructureToPtr(ncParams, lParam, True)
                     End If
 
             End Select
