@@ -102,8 +102,8 @@ Module Com
     Public ZipPackaging As IO.Packaging.ZipPackage
 
     Public Enum HookType
-        WH_KEYBOARD_LL = 2
-        WH_KEYBOARD_PRESS = 13
+        WH_KEYBOARD = 2
+        WH_KEYBOARD_LL = 13
     End Enum
 
     Public HasRecPen As Boolean            '有无记忆笔
@@ -187,8 +187,7 @@ Module Com
         ' Icon.FromHandle does not take ownership of the handle, so ExtractIconEx's handle is
         ' released with DestroyIcon.
         DestroyIcon(fileHandle)
-        Dim btp As Image = ico.ToBitmap()
-        TP.FileIcon.Images.Add(FileType, btp)
+        TP.FileIcon.Images.Add(FileType, ico.ToBitmap())
     End Sub
 
     ''' <summary>
@@ -309,14 +308,13 @@ Module Com
                     My.Computer.FileSystem.DeleteFile(tmpFileName)
                 End If
                 My.Computer.Network.DownloadFile("http://www.updates.example/update/Duotab.txt", tmpFileName)
-                Dim objEncoding As System.Text.Encoding = System.Text.Encoding.ASCII
-                Dim strContent As String = My.Computer.FileSystem.ReadAllText(tmpFileName, objEncoding)
+                Dim strContent As String = My.Computer.FileSystem.ReadAllText(tmpFileName, System.Text.Encoding.ASCII)
                 Dim SL As String()
-                Dim SLNUm As Short = My.Application.Info.Version.ToString.Replace(".", "")
+                Dim CurVerNum As Short = My.Application.Info.Version.ToString.Replace(".", "")
                 ' The text is read as "version,notes", both kept in NewVersion. Both versions need
                 ' the same number of digits for the number comparison to order them.
                 SL = strContent.Split(",")
-                If CShort(SL(0).Replace(".", "")) > SLNUm Then
+                If CShort(SL(0).Replace(".", "")) > CurVerNum Then
                     FindNewVersion = True
                     NewVersion(0) = SL(0)
                     NewVersion(1) = SL(1)
@@ -365,7 +363,7 @@ Module Com
         HookProc = New CallBack(AddressOf MyKeyboardProc)
         ' Hook id 2 with the current thread id and no module handle hooks this thread only. wParam
         ' is then the virtual-key code and lParam the keystroke flags read below.
-        hnexthookproc = SetWindowsHookEx(HookType.WH_KEYBOARD_LL, HookProc, _
+        hnexthookproc = SetWindowsHookEx(HookType.WH_KEYBOARD, HookProc, _
                                          CInt(System.IntPtr.Zero), _
                                          GetCurrentThreadId())
     End Sub
@@ -386,7 +384,7 @@ Module Com
                 Select Case Control.ModifierKeys
                     Case Keys.Control
                         Select Case wParam
-                            Case 38   'ctrl+up
+                            Case Keys.Up   'ctrl+up
                                 Try
                                     ' Ctrl+Up opens a new drawing from acadiso.dwt. A failure is
                                     ' ignored and the key is still swallowed.
@@ -403,7 +401,7 @@ Module Com
                             ' Ctrl+` toggles the menu bar and the extra command bar together. It
                             ' stores the choice as HideMenu 1 or 0 under the add-in's key in the
                             ' current user's AutoCAD profile.
-                            Case 192     'ctrl+`
+                            Case Keys.Oemtilde     'ctrl+`
                                 Dim reg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.RegistryProductRootKey + "\Applications\AutoCAD Duotab.dll", True)
                                 If TP.HideMenu Then
                                     reg.SetValue("HideMenu", 0)
@@ -422,10 +420,10 @@ Module Com
                         End Select
                     Case Keys.Shift
                         Select Case wParam
-                            Case 9    'shift+tab
+                            Case Keys.Tab    'shift+tab
                                 Try
                                     Dim IsorgBase As Boolean = False
-                                    Dim acDocMgr As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
+                                    Dim acDoc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
                                     Dim docObj As Object = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.AcadDocument
 
                                     Dim ls As Object = docObj.layouts
@@ -434,7 +432,7 @@ Module Com
                                     Dim i As Integer = docObj.ActiveLayout.TabOrder
                                     ' Switching layouts from a hook, outside any command, needs
                                     ' the document locked.
-                                    Using docLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = acDocMgr.LockDocument
+                                    Using docLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = acDoc.LockDocument
                                         ' TabOrder counts Model as 0, so LayoutCount - 1 is the
                                         ' last layout and Shift+Tab wraps to Model. Otherwise it
                                         ' moves to the layout whose TabOrder is one higher.
@@ -461,16 +459,16 @@ Module Com
                         Select Case wParam
                             ' Keys 1 to 9 (wParam 49 to 57) pick tabs 0 to 8. A missing tab throws
                             ' and is ignored, but the key is still swallowed.
-                            Case 49 To 57   'alt+num1~9
+                            Case Keys.D1 To Keys.D9   'alt+num1~9
                                 Try
-                                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(wParam - 49).Tag.doc
+                                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(wParam - Keys.D1).Tag.doc
                                 Catch ex As Exception
 
                                 End Try
 
                                 MyKeyboardProc = 1
                             ' Alt+0 picks the tenth tab, index 9.
-                            Case 48     'alt+num0
+                            Case Keys.D0     'alt+num0
                                 Try
                                     Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = TP.DocsPanels.Items(9).Tag.doc
                                 Catch ex As Exception
@@ -503,7 +501,7 @@ Module Com
 
                                 End If
 
-                                If wParam = 192 Then
+                                If wParam = Keys.Oemtilde Then
                                     MouseMenuMod.UseMM = Not MouseMenuMod.UseMM
                                     Try
                                         Dim regUseMM As RegistryKey

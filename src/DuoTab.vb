@@ -11,10 +11,10 @@ Public Class DuoTab
     ''' AutoCAD版本信息
     ''' </summary>
     ''' <remarks></remarks>
-    Private VV As Single = CSng(Application.Version.Major & "." & Application.Version.Minor)
+    Private AcadVer As Single = CSng(Application.Version.Major & "." & Application.Version.Minor)
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
-        If VV < 17.2 Then
+        If AcadVer < 17.2 Then
             MsgBox("抱歉，该程序仅支持AutoCAD2009及以上版本。", MsgBoxStyle.Information, "较低的AutoCAD版本")
             Exit Sub
         End If
@@ -37,7 +37,7 @@ Public Class DuoTab
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
-        If VV >= 17.2 Then
+        If AcadVer >= 17.2 Then
             Call DocTabPanelSub()
         End If
     End Sub
@@ -84,7 +84,7 @@ Public Class DuoTab
         '退出Auto，值得注意的是，vs的调试中经常出现Autocad不正常退出，而绕过这个事件
         AddHandler Application.QuitWillStart, AddressOf AppQuit
 
-        Dim db As Document = Application.DocumentManager.MdiActiveDocument
+        Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim ds() As Document = Nothing
 
         ' The array is sized to the exact document count before CopyTo fills it from index 0.
@@ -126,7 +126,7 @@ Public Class DuoTab
             Else
                 Com.DTP.Visible = True
             End If
-            Com.TP.IniDocs(ds, db)
+            Com.TP.IniDocs(ds, doc)
         Else
             ' If the palette already exists, a repeated call only toggles its visibility.
             Com.DTP.Visible = Not Com.DTP.Visible
@@ -304,14 +304,14 @@ Public Class DuoTab
             CommonUse.ClipBoardPanel.MinimumSize = New System.Drawing.Size(200, 20)
             ' These handlers are added only when the palette is first created, so repeated
             ' CLIPBOARD commands do not add them again.
-            AddHandler Application.DocumentManager.DocumentCreated, AddressOf docColDocAct
-            AddHandler Application.DocumentManager.DocumentDestroyed, AddressOf docColDocAct2
+            AddHandler Application.DocumentManager.DocumentCreated, AddressOf docColDocCreated
+            AddHandler Application.DocumentManager.DocumentDestroyed, AddressOf docColDocDestroyed
             CommonUse.ClipBoardPanel.Visible = True
         Else
             CommonUse.ClipBoardPanel.Visible = True
         End If
     End Sub
-    Public Sub docColDocAct(ByVal senderObj As Object, ByVal docColDocActEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentCollectionEventArgs)
+    Public Sub docColDocCreated(ByVal senderObj As Object, ByVal docColDocCreatedEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentCollectionEventArgs)
         ' On create with one document, the visibility saved when a drawing was destroyed is
         ' restored.
         If Application.DocumentManager.Count = 1 Then
@@ -319,7 +319,7 @@ Public Class DuoTab
             CommonUse.PreVi = CommonUse.ClipBoardPanel.Visible
         End If
     End Sub
-    Public Sub docColDocAct2(ByVal senderObj As Object, ByVal docColDocActEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentDestroyedEventArgs)
+    Public Sub docColDocDestroyed(ByVal senderObj As Object, ByVal docColDocDestroyedEvtArgs As Autodesk.AutoCAD.ApplicationServices.DocumentDestroyedEventArgs)
         ' On destroy with a count of 1, the visibility is saved before the palette is hidden.
         If Application.DocumentManager.Count = 1 Then
             CommonUse.PreVi = CommonUse.ClipBoardPanel.Visible
