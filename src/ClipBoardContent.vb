@@ -20,7 +20,7 @@ Public Class ClipBoardContent
     ''' <summary>
     ''' Unregisters with the same OS branch that Load used to register. Any failure is ignored.
     ''' </summary>
-    Private Sub Form1_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub ClipBoardContent_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Try
             If OSVersion >= 6 Then
                 ClipApi.RemoveClipboardFormatListener(Me.Handle)
@@ -77,7 +77,7 @@ Public Class ClipBoardContent
             ClipMode.ImgDown = My.Resources.Resources.CopyDown
         End If
     End Sub
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub ClipBoardContent_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         CommonUse.ClipBoardHeight = TableLayoutPanel1.Height - 78
         ' CreateSubKey makes the key if it is missing. The toggle handlers use OpenSubKey with
         ' write access, which returns Nothing for a missing key, so they depend on Load having run
@@ -287,7 +287,7 @@ Public Class ClipBoardContent
             TitleLabel1.MyText = "双击要粘贴的项"
         End If
     End Sub
-    Private Sub RecButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllClip.Click
+    Private Sub ClearAllClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllClip.Click
         Dim Lcon As List(Of Control) = FlowLayoutPanel1.Controls.Cast(Of Control)().ToList()
         FlowLayoutPanel1.Controls.Clear()
         Lcon.ForEach(Sub(c) c.Dispose())
@@ -388,7 +388,7 @@ Public Class ClipBoardContent
         Tips.Show("切换选择集模式" & Chr(10) & "重载选择集 或 叠加选择集", sender, 0, sender.height + 5)
     End Sub
 
-    Private Sub MuiltClip_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles OnEye.MouseEnter
+    Private Sub OnEye_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles OnEye.MouseEnter
         Tips.Show("切换捕捉模式(临时)" & Chr(10) & "仅面板可见时捕捉 或 总是捕捉", sender, 0, sender.height + 5)
     End Sub
 
@@ -457,13 +457,13 @@ Public Class ClipBoardContent
     ''' MousePosition is already in screen coordinates. Both the start and current Y pass through
     ''' the same PointToScreen, so the offset cancels out of the drag delta.
     ''' </summary>
-    Private Sub Panel2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseDown
+    Private Sub TableLayoutPanel1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseDown
         ReSiz = True
         OldHeigth = TableLayoutPanel1.RowStyles(2).Height
         OldY = Me.PointToScreen(MousePosition).Y
     End Sub
 
-    Private Sub Panel2_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseMove
+    Private Sub TableLayoutPanel1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseMove
         If ReSiz Then
             ' Row 2 is clamped to 0 .. table height - 78. For example, a 498 px table allows at
             ' most 420. Reaching the maximum sets Tag to "Lock", which makes the row follow later
@@ -482,7 +482,7 @@ Public Class ClipBoardContent
         End If
     End Sub
 
-    Private Sub Panel2_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseUp
+    Private Sub TableLayoutPanel1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseUp
         ReSiz = False
         ' Only unlocked heights are saved. A locked row is recomputed from the table height
         ' instead.
