@@ -110,7 +110,7 @@ Public Class ClipBoardContent
     ''' names the viewer after a removed next one or is passed on.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        If OSVersion < 6 AndAlso m.Msg = &H308 Then ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
+        If OSVersion < 6 AndAlso m.Msg = ClipApi.WM_DRAWCLIPBOARD Then ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
         If OSVersion < 6 AndAlso m.Msg = &H30D Then
             If m.WParam = nextClipboardViewer Then nextClipboardViewer = m.LParam Else ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
         End If
@@ -119,7 +119,7 @@ Public Class ClipBoardContent
             Exit Sub
         End If
         If OSVersion >= 6 Then
-            If m.Msg = &H31D Then
+            If m.Msg = ClipApi.WM_CLIPBOARDUPDATE Then
                 ' These early Exit Sub returns leave without calling MyBase.WndProc for this
                 ' message.
                 If ClipBoardPanel.Visible = False AndAlso OneEyeMode = 1 Then Exit Sub
@@ -188,7 +188,7 @@ Public Class ClipBoardContent
                 End If
             End If
         Else
-            If m.Msg = &H308 Then
+            If m.Msg = ClipApi.WM_DRAWCLIPBOARD Then
                 If ClipBoardPanel.Visible = False AndAlso OneEyeMode = 1 Then Exit Sub
                 Dim iData As IDataObject = Clipboard.GetDataObject
                 If iData.GetFormats.Length = 0 Then Exit Sub
