@@ -31,8 +31,8 @@ Public Class ClipBoardContent
 
         End Try
     End Sub
-    Private Sub ChangeOnEyeMode(ByVal DBMode As Integer)
-        If DBMode = 1 Then
+    Private Sub ChangeOnEyeMode(ByVal EyeMode As Integer)
+        If EyeMode = 1 Then
             OnEye.BackgroundImage = My.Resources.Resources.OneEye
             OnEye.ImgNomal = My.Resources.Resources.OneEye
             OnEye.ImgDown = My.Resources.Resources.OneEyeDown
@@ -432,7 +432,7 @@ Public Class ClipBoardContent
         End Try
     End Sub
     Private Function MatchImage(ByVal Image1 As Bitmap, ByVal Image2 As Bitmap) As Boolean
-        Dim bl As Boolean = True
+        Dim Matched As Boolean = True
         Dim MS As New MemoryStream()
         Dim MS2 As New MemoryStream()
         Image1.Save(MS, System.Drawing.Imaging.ImageFormat.Bmp)
@@ -441,9 +441,9 @@ Public Class ClipBoardContent
         Dim Data2() As Byte = MS2.GetBuffer
         If Data1.Length <> Data2.Length Then Return False
         For i = 0 To Data1.Length - 1
-            If Data1(i) <> Data2(i) Then bl = False : Exit For
+            If Data1(i) <> Data2(i) Then Matched = False : Exit For
         Next
-        Return bl
+        Return Matched
     End Function
 
 
