@@ -563,10 +563,9 @@ Public Class ClipBoardContent
     End Sub
 
     Private Sub SaveSelection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveSelection.Click
-        Dim doc As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         ' Only objects already selected in the active drawing are saved. Without a selection
         ' nothing happens.
-        Dim psr As PromptSelectionResult = doc.SelectImplied
+        Dim psr As PromptSelectionResult = Application.DocumentManager.MdiActiveDocument.Editor.SelectImplied
         If psr.Status = PromptStatus.OK Then
             Dim SelctionLabel As New SlecetionLabel
 
