@@ -55,7 +55,7 @@ Public Class FileBang
     ''' MouseClick is raised before MouseUp, so after a drag or swipe IsMoving or IsDelete is still
     ''' set and the click is ignored.
     ''' </summary>
-    Private Sub paths_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
+    Private Sub FileBang_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
         If Not IsMoving AndAlso Not IsDelete AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
             If Not InFind AndAlso Not IsDel Then
                 If IO.File.Exists(Me.FileName) Then
@@ -249,7 +249,7 @@ Public Class FileBang
         Me.Refresh()
     End Sub
 
-    Private Sub paths_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub FileBang_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim G As Graphics = e.Graphics
         G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         G.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
