@@ -47,8 +47,7 @@ Public Class FileBang
         Me.FileName = name
         Me.Index1 = ins
         ' Slots are Height + 1 apart: with the 24 px height, index 3 starts at Top 75.
-        Dim y = ins * (Me.Height + 1)
-        Me.Top = y
+        Me.Top = ins * (Me.Height + 1)
     End Sub
 
     ''' <summary>
@@ -212,8 +211,7 @@ Public Class FileBang
                     ' slot 2.
                     Me.Top = Math.Min(Math.Max(Y1, 0), Me.Parent.Height - Me.Height)
                     Dim Index2 As Integer = index
-                    Dim A As Integer = Me.Location.Y \ Me.Height
-                    Index2 = Math.Min(A, WGS.Panel1.Controls.Count - 1)
+                    Index2 = Math.Min(Me.Location.Y \ Me.Height, WGS.Panel1.Controls.Count - 1)
                     If index <> Index2 Then
                         WGS.ReSortIndex(index, Index2)
                     End If
@@ -229,8 +227,7 @@ Public Class FileBang
         ' button leaves them set. The press ends wherever the button is released.
         If Not InFind AndAlso Not IsDel Then
             Dim Index2 As Integer = index
-            Dim A As Integer = Me.Location.Y \ Me.Height
-            Index2 = Math.Min(A, WGS.Panel1.Controls.Count - 1)
+            Index2 = Math.Min(Me.Location.Y \ Me.Height, WGS.Panel1.Controls.Count - 1)
             If index <> Index2 Then
                 WGS.ReSortIndex(index, Index2)
             End If
