@@ -17,7 +17,7 @@ Public Class FileBang
     Private IsDel As Boolean = False
     Private PrePoint As Point
     Private Tolocation As Point
-    Private YY As Int16 = 0
+    Private MoveStep As Int16 = 0
     Private DeltaY As Single
     Private Index1 As Integer
     Private Ms As MouseState = MouseState.MouseOut
@@ -33,11 +33,11 @@ Public Class FileBang
     ''' the integer Top cannot leave it off target.
     ''' </summary>
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
-        If YY = 5 Then
+        If MoveStep = 5 Then
             Me.Location = Tolocation
             Timer2.Stop()
         Else
-            YY += 1
+            MoveStep += 1
             Me.Top += DeltaY
         End If
     End Sub
@@ -353,7 +353,7 @@ Public Class FileBang
             ' The tile moves to its new slot in five Timer2 steps.
             Tolocation = New Point(Left, value * (Height + 1))
             DeltaY = (Tolocation.Y - Top) / 5
-            YY = 0
+            MoveStep = 0
             Timer2.Start()
         End Set
     End Property
