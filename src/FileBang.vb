@@ -26,7 +26,7 @@ Public Class FileBang
     Private Deleting As Boolean
     Private Alpha As Integer = 0
     Private WaitN As Integer = 0
-    Private GR As Boolean = True
+    Private ScrollingLeft As Boolean = True
 
     ''' <summary>
     ''' After five steps of DeltaY the tile is set exactly to Tolocation, so rounding DeltaY into
@@ -160,7 +160,7 @@ Public Class FileBang
         ' Resets the marquee so the next hover starts at the left edge with a fresh wait.
         WaitN = 0
         TextPosX = LL.Width
-        GR = True
+        ScrollingLeft = True
         Tips.RemoveAll()
         Ms = MouseState.MouseOut
         Me.Refresh()
@@ -304,7 +304,7 @@ Public Class FileBang
     ''' LL.Width by up to 5 px; the last branch snaps it back and stops.
     ''' </summary>
     Private Sub ShowAllname_Tick(sender As Object, e As EventArgs) Handles ShowAllname.Tick
-        If GR Then
+        If ScrollingLeft Then
             If TextPosX + Length > Width - LL.Width - 42 Then
                 If WaitN = 30 Then
                     TextPosX -= 1
@@ -313,7 +313,7 @@ Public Class FileBang
                 End If
             Else
                 WaitN = -30
-                GR = False
+                ScrollingLeft = False
             End If
         ElseIf TextPosX < LL.Width Then
             If WaitN = 30 Then
@@ -324,7 +324,7 @@ Public Class FileBang
         Else
             WaitN = 0
             TextPosX = LL.Width
-            GR = True
+            ScrollingLeft = True
             ShowAllname.Stop()
         End If
         Me.Refresh()
