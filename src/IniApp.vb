@@ -1,7 +1,7 @@
 Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
 
 Public Class IniApp
-    Dim En As Integer = 0
+    Dim Ticks As Integer = 0
     Dim Up As Boolean = True
 
     ''' <summary>
@@ -9,15 +9,15 @@ Public Class IniApp
     ''' countdown drops, e.g. tick 10 shows 2 seconds.
     ''' </summary>
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        If En = 30 Then
+        If Ticks = 30 Then
             Timer1.Stop()
             TP.Ining()
             Me.Dispose()
         Else
             SetForegroundWindow(Application.MainWindow.Handle)
-            En += 1
-            If En Mod 10 = 0 Then
-                Label1.Text = "正在初始化(" & 3 - En \ 10 & "秒)" & vbLf & "请勿进行任何操作"
+            Ticks += 1
+            If Ticks Mod 10 = 0 Then
+                Label1.Text = "正在初始化(" & 3 - Ticks \ 10 & "秒)" & vbLf & "请勿进行任何操作"
             End If
             If Me.Opacity > 0.8 Then
                 Up = False
