@@ -196,8 +196,7 @@ Public Class ClipLabel
         Dim ActHeight As Int32 = ActRight.Y - ActLeft.Y
         Dim ImgOp As New Bitmap(ActWidth, ActHeight)
         Dim CloneRect As New Rectangle(ActLeft.X, ActLeft.Y, ActWidth, ActHeight)
-        Dim format As Imaging.PixelFormat = Img0.PixelFormat
-        Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, format)
+        Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, Img0.PixelFormat)
         Dim Snap As Bitmap = StrechImg(cloneBitmap, True)
         ImgOp.Dispose()
         ImgThum.Dispose()
@@ -236,8 +235,7 @@ Public Class ClipLabel
     Public Function GetUp(ByVal imgs As Bitmap) As Integer
         For i = 0 To ImgH - 1
             For j = 0 To ImgW - 1
-                Dim rep As Integer = imgs.GetPixel(j, i).A
-                If rep <> 0 Then
+                If imgs.GetPixel(j, i).A <> 0 Then
                     Return Math.Max(0, i)
                 End If
             Next
