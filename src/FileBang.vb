@@ -184,16 +184,16 @@ Public Class FileBang
                 If IsDelete Then
                     Dim X1 As Double = PreLocation.X + Me.PointToScreen(e.Location).X - PrePoint.X
                     Me.Left = Math.Min(Math.Max(X1, 0), Me.Parent.Width - 120)
-                    Dim A1 = Me.PointToScreen(e.Location).X - PrePoint.X
+                    Dim OffsetX = Me.PointToScreen(e.Location).X - PrePoint.X
                     ' Releasing after 120 px to the right removes the tile. The red tint's alpha
                     ' is the offset clamped to 0..255, so 60 px gives 60 and a leftward swipe
                     ' gives 0.
-                    If A1 >= 120 Then
+                    If OffsetX >= 120 Then
                         Deleting = True
                     Else
                         Deleting = False
                     End If
-                    Alpha = Math.Max(Math.Min(A1, 255), 0)
+                    Alpha = Math.Max(Math.Min(OffsetX, 255), 0)
                     Me.Refresh()
                 Else
                     ' A 20 px horizontal move before any vertical drag makes the gesture a swipe;
