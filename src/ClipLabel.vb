@@ -175,8 +175,8 @@ Public Class ClipLabel
     ''' 120 pixels wide. It then scales those bounds back by the ratio and crops the full image
     ''' to them.
     ''' </summary>
-    Public Sub getViewImg(ByVal Ob() As Object)
-        Dim Img0 As Bitmap = Ob(0)
+    Public Sub getViewImg(ByVal ThreadArgs() As Object)
+        Dim Img0 As Bitmap = ThreadArgs(0)
         Dim BackC As Color = GetBackColor(Img0)
         Img0.MakeTransparent(BackC)
         ' The Int16 conversion rounds the ratio. For example, 600/120 gives 5, 180/120 (1.5)
@@ -202,7 +202,7 @@ Public Class ClipLabel
         ImgThum.Dispose()
         cloneBitmap.Dispose()
         ' The snapshot is set and painted on the UI thread that created this item.
-        CType(Ob(1), System.Threading.SynchronizationContext).Post(Sub()
+        CType(ThreadArgs(1), System.Threading.SynchronizationContext).Post(Sub()
                                                                         MySnapShot = Snap
                                                                         Refresh()
                                                                     End Sub, Nothing)
