@@ -20,7 +20,7 @@ Public Class ClipBoardContent
     ''' <summary>
     ''' Unregisters with the same OS branch that Load used to register. Any failure is ignored.
     ''' </summary>
-    Private Sub Form1_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub ClipBoardContent_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Try
             If OSVersion >= 6 Then
                 ClipApi.RemoveClipboardFormatListener(Me.Handle)
@@ -31,8 +31,8 @@ Public Class ClipBoardContent
 
         End Try
     End Sub
-    Private Sub ChangeOnEyeMode(ByVal DBMode As Integer)
-        If DBMode = 1 Then
+    Private Sub ChangeOnEyeMode(ByVal EyeMode As Integer)
+        If EyeMode = 1 Then
             OnEye.BackgroundImage = My.Resources.Resources.OneEye
             OnEye.ImgNomal = My.Resources.Resources.OneEye
             OnEye.ImgDown = My.Resources.Resources.OneEyeDown
@@ -77,7 +77,7 @@ Public Class ClipBoardContent
             ClipMode.ImgDown = My.Resources.Resources.CopyDown
         End If
     End Sub
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub ClipBoardContent_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         CommonUse.ClipBoardHeight = TableLayoutPanel1.Height - 78
         ' CreateSubKey makes the key if it is missing. The toggle handlers use OpenSubKey with
         ' write access, which returns Nothing for a missing key, so they depend on Load having run
@@ -110,7 +110,7 @@ Public Class ClipBoardContent
     ''' names the viewer after a removed next one or is passed on.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        If OSVersion < 6 AndAlso m.Msg = &H308 Then ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
+        If OSVersion < 6 AndAlso m.Msg = ClipApi.WM_DRAWCLIPBOARD Then ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
         If OSVersion < 6 AndAlso m.Msg = &H30D Then
             If m.WParam = nextClipboardViewer Then nextClipboardViewer = m.LParam Else ClipApi.SendMessage(nextClipboardViewer, m.Msg, m.WParam, m.LParam)
         End If
@@ -119,7 +119,7 @@ Public Class ClipBoardContent
             Exit Sub
         End If
         If OSVersion >= 6 Then
-            If m.Msg = &H31D Then
+            If m.Msg = ClipApi.WM_CLIPBOARDUPDATE Then
                 ' These early Exit Sub returns leave without calling MyBase.WndProc for this
                 ' message.
                 If ClipBoardPanel.Visible = False AndAlso OneEyeMode = 1 Then Exit Sub
@@ -188,7 +188,7 @@ Public Class ClipBoardContent
                 End If
             End If
         Else
-            If m.Msg = &H308 Then
+            If m.Msg = ClipApi.WM_DRAWCLIPBOARD Then
                 If ClipBoardPanel.Visible = False AndAlso OneEyeMode = 1 Then Exit Sub
                 Dim iData As IDataObject = Clipboard.GetDataObject
                 If iData.GetFormats.Length = 0 Then Exit Sub
@@ -287,7 +287,7 @@ Public Class ClipBoardContent
             TitleLabel1.MyText = "双击要粘贴的项"
         End If
     End Sub
-    Private Sub RecButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllClip.Click
+    Private Sub ClearAllClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllClip.Click
         Dim Lcon As List(Of Control) = FlowLayoutPanel1.Controls.Cast(Of Control)().ToList()
         FlowLayoutPanel1.Controls.Clear()
         Lcon.ForEach(Sub(c) c.Dispose())
@@ -388,7 +388,7 @@ Public Class ClipBoardContent
         Tips.Show("切换选择集模式" & Chr(10) & "重载选择集 或 叠加选择集", sender, 0, sender.height + 5)
     End Sub
 
-    Private Sub MuiltClip_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles OnEye.MouseEnter
+    Private Sub OnEye_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles OnEye.MouseEnter
         Tips.Show("切换捕捉模式(临时)" & Chr(10) & "仅面板可见时捕捉 或 总是捕捉", sender, 0, sender.height + 5)
     End Sub
 
@@ -432,7 +432,7 @@ Public Class ClipBoardContent
         End Try
     End Sub
     Private Function MatchImage(ByVal Image1 As Bitmap, ByVal Image2 As Bitmap) As Boolean
-        Dim bl As Boolean = True
+        Dim Matched As Boolean = True
         Dim MS As New MemoryStream()
         Dim MS2 As New MemoryStream()
         Image1.Save(MS, System.Drawing.Imaging.ImageFormat.Bmp)
@@ -441,9 +441,9 @@ Public Class ClipBoardContent
         Dim Data2() As Byte = MS2.GetBuffer
         If Data1.Length <> Data2.Length Then Return False
         For i = 0 To Data1.Length - 1
-            If Data1(i) <> Data2(i) Then bl = False : Exit For
+            If Data1(i) <> Data2(i) Then Matched = False : Exit For
         Next
-        Return bl
+        Return Matched
     End Function
 
 
@@ -457,13 +457,13 @@ Public Class ClipBoardContent
     ''' MousePosition is already in screen coordinates. Both the start and current Y pass through
     ''' the same PointToScreen, so the offset cancels out of the drag delta.
     ''' </summary>
-    Private Sub Panel2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseDown
+    Private Sub TableLayoutPanel1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseDown
         ReSiz = True
         OldHeigth = TableLayoutPanel1.RowStyles(2).Height
         OldY = Me.PointToScreen(MousePosition).Y
     End Sub
 
-    Private Sub Panel2_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseMove
+    Private Sub TableLayoutPanel1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseMove
         If ReSiz Then
             ' Row 2 is clamped to 0 .. table height - 78. For example, a 498 px table allows at
             ' most 420. Reaching the maximum sets Tag to "Lock", which makes the row follow later
@@ -482,7 +482,7 @@ Public Class ClipBoardContent
         End If
     End Sub
 
-    Private Sub Panel2_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseUp
+    Private Sub TableLayoutPanel1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TableLayoutPanel1.MouseUp
         ReSiz = False
         ' Only unlocked heights are saved. A locked row is recomputed from the table height
         ' instead.
@@ -563,10 +563,9 @@ Public Class ClipBoardContent
     End Sub
 
     Private Sub SaveSelection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveSelection.Click
-        Dim doc As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         ' Only objects already selected in the active drawing are saved. Without a selection
         ' nothing happens.
-        Dim psr As PromptSelectionResult = doc.SelectImplied
+        Dim psr As PromptSelectionResult = Application.DocumentManager.MdiActiveDocument.Editor.SelectImplied
         If psr.Status = PromptStatus.OK Then
             Dim SelctionLabel As New SlecetionLabel
 

@@ -175,8 +175,8 @@ Public Class ClipLabel
     ''' 120 pixels wide. It then scales those bounds back by the ratio and crops the full image
     ''' to them.
     ''' </summary>
-    Public Sub getViewImg(ByVal Ob() As Object)
-        Dim Img0 As Bitmap = Ob(0)
+    Public Sub getViewImg(ByVal ThreadArgs() As Object)
+        Dim Img0 As Bitmap = ThreadArgs(0)
         Dim BackC As Color = GetBackColor(Img0)
         Img0.MakeTransparent(BackC)
         ' The Int16 conversion rounds the ratio. For example, 600/120 gives 5, 180/120 (1.5)
@@ -196,14 +196,13 @@ Public Class ClipLabel
         Dim ActHeight As Int32 = ActRight.Y - ActLeft.Y
         Dim ImgOp As New Bitmap(ActWidth, ActHeight)
         Dim CloneRect As New Rectangle(ActLeft.X, ActLeft.Y, ActWidth, ActHeight)
-        Dim format As Imaging.PixelFormat = Img0.PixelFormat
-        Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, format)
+        Dim cloneBitmap As Bitmap = Img0.Clone(CloneRect, Img0.PixelFormat)
         Dim Snap As Bitmap = StrechImg(cloneBitmap, True)
         ImgOp.Dispose()
         ImgThum.Dispose()
         cloneBitmap.Dispose()
         ' The snapshot is set and painted on the UI thread that created this item.
-        CType(Ob(1), System.Threading.SynchronizationContext).Post(Sub()
+        CType(ThreadArgs(1), System.Threading.SynchronizationContext).Post(Sub()
                                                                         MySnapShot = Snap
                                                                         Refresh()
                                                                     End Sub, Nothing)
@@ -236,8 +235,7 @@ Public Class ClipLabel
     Public Function GetUp(ByVal imgs As Bitmap) As Integer
         For i = 0 To ImgH - 1
             For j = 0 To ImgW - 1
-                Dim rep As Integer = imgs.GetPixel(j, i).A
-                If rep <> 0 Then
+                If imgs.GetPixel(j, i).A <> 0 Then
                     Return Math.Max(0, i)
                 End If
             Next

@@ -17,7 +17,7 @@ Public Class FileBang
     Private IsDel As Boolean = False
     Private PrePoint As Point
     Private Tolocation As Point
-    Private YY As Int16 = 0
+    Private MoveStep As Int16 = 0
     Private DeltaY As Single
     Private Index1 As Integer
     Private Ms As MouseState = MouseState.MouseOut
@@ -26,18 +26,18 @@ Public Class FileBang
     Private Deleting As Boolean
     Private Alpha As Integer = 0
     Private WaitN As Integer = 0
-    Private GR As Boolean = True
+    Private ScrollingLeft As Boolean = True
 
     ''' <summary>
     ''' After five steps of DeltaY the tile is set exactly to Tolocation, so rounding DeltaY into
     ''' the integer Top cannot leave it off target.
     ''' </summary>
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
-        If YY = 5 Then
+        If MoveStep = 5 Then
             Me.Location = Tolocation
             Timer2.Stop()
         Else
-            YY += 1
+            MoveStep += 1
             Me.Top += DeltaY
         End If
     End Sub
@@ -47,15 +47,14 @@ Public Class FileBang
         Me.FileName = name
         Me.Index1 = ins
         ' Slots are Height + 1 apart: with the 24 px height, index 3 starts at Top 75.
-        Dim y = ins * (Me.Height + 1)
-        Me.Top = y
+        Me.Top = ins * (Me.Height + 1)
     End Sub
 
     ''' <summary>
     ''' MouseClick is raised before MouseUp, so after a drag or swipe IsMoving or IsDelete is still
     ''' set and the click is ignored.
     ''' </summary>
-    Private Sub paths_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
+    Private Sub FileBang_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
         If Not IsMoving AndAlso Not IsDelete AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
             If Not InFind AndAlso Not IsDel Then
                 If IO.File.Exists(Me.FileName) Then
@@ -161,7 +160,7 @@ Public Class FileBang
         ' Resets the marquee so the next hover starts at the left edge with a fresh wait.
         WaitN = 0
         TextPosX = LL.Width
-        GR = True
+        ScrollingLeft = True
         Tips.RemoveAll()
         Ms = MouseState.MouseOut
         Me.Refresh()
@@ -185,16 +184,16 @@ Public Class FileBang
                 If IsDelete Then
                     Dim X1 As Double = PreLocation.X + Me.PointToScreen(e.Location).X - PrePoint.X
                     Me.Left = Math.Min(Math.Max(X1, 0), Me.Parent.Width - 120)
-                    Dim A1 = Me.PointToScreen(e.Location).X - PrePoint.X
+                    Dim OffsetX = Me.PointToScreen(e.Location).X - PrePoint.X
                     ' Releasing after 120 px to the right removes the tile. The red tint's alpha
                     ' is the offset clamped to 0..255, so 60 px gives 60 and a leftward swipe
                     ' gives 0.
-                    If A1 >= 120 Then
+                    If OffsetX >= 120 Then
                         Deleting = True
                     Else
                         Deleting = False
                     End If
-                    Alpha = Math.Max(Math.Min(A1, 255), 0)
+                    Alpha = Math.Max(Math.Min(OffsetX, 255), 0)
                     Me.Refresh()
                 Else
                     ' A 20 px horizontal move before any vertical drag makes the gesture a swipe;
@@ -212,8 +211,7 @@ Public Class FileBang
                     ' slot 2.
                     Me.Top = Math.Min(Math.Max(Y1, 0), Me.Parent.Height - Me.Height)
                     Dim Index2 As Integer = index
-                    Dim A As Integer = Me.Location.Y \ Me.Height
-                    Index2 = Math.Min(A, WGS.Panel1.Controls.Count - 1)
+                    Index2 = Math.Min(Me.Location.Y \ Me.Height, WGS.Panel1.Controls.Count - 1)
                     If index <> Index2 Then
                         WGS.ReSortIndex(index, Index2)
                     End If
@@ -229,8 +227,7 @@ Public Class FileBang
         ' button leaves them set. The press ends wherever the button is released.
         If Not InFind AndAlso Not IsDel Then
             Dim Index2 As Integer = index
-            Dim A As Integer = Me.Location.Y \ Me.Height
-            Index2 = Math.Min(A, WGS.Panel1.Controls.Count - 1)
+            Index2 = Math.Min(Me.Location.Y \ Me.Height, WGS.Panel1.Controls.Count - 1)
             If index <> Index2 Then
                 WGS.ReSortIndex(index, Index2)
             End If
@@ -249,7 +246,7 @@ Public Class FileBang
         Me.Refresh()
     End Sub
 
-    Private Sub paths_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub FileBang_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim G As Graphics = e.Graphics
         G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         G.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
@@ -307,7 +304,7 @@ Public Class FileBang
     ''' LL.Width by up to 5 px; the last branch snaps it back and stops.
     ''' </summary>
     Private Sub ShowAllname_Tick(sender As Object, e As EventArgs) Handles ShowAllname.Tick
-        If GR Then
+        If ScrollingLeft Then
             If TextPosX + Length > Width - LL.Width - 42 Then
                 If WaitN = 30 Then
                     TextPosX -= 1
@@ -316,7 +313,7 @@ Public Class FileBang
                 End If
             Else
                 WaitN = -30
-                GR = False
+                ScrollingLeft = False
             End If
         ElseIf TextPosX < LL.Width Then
             If WaitN = 30 Then
@@ -327,7 +324,7 @@ Public Class FileBang
         Else
             WaitN = 0
             TextPosX = LL.Width
-            GR = True
+            ScrollingLeft = True
             ShowAllname.Stop()
         End If
         Me.Refresh()
@@ -356,7 +353,7 @@ Public Class FileBang
             ' The tile moves to its new slot in five Timer2 steps.
             Tolocation = New Point(Left, value * (Height + 1))
             DeltaY = (Tolocation.Y - Top) / 5
-            YY = 0
+            MoveStep = 0
             Timer2.Start()
         End Set
     End Property
