@@ -131,10 +131,10 @@ Public Class ClipBoardContent
                     ClipApi.GetClipBoard = True
                     Exit Sub
                 End If
-                ' Content in format Fs becomes an AutoCAD entry only if the clipboard also yields
+                ' Content in format AcadClipFormat becomes an AutoCAD entry only if the clipboard also yields
                 ' an image to use as its thumbnail. A missing image or a failing GetImage drops
                 ' the change entirely.
-                If Clipboard.ContainsData(Fs) Then
+                If Clipboard.ContainsData(AcadClipFormat) Then
                     Dim SnapShot As Bitmap = Nothing
                     Try
 
@@ -145,7 +145,7 @@ Public Class ClipBoardContent
                     End Try
                     AddClip(iData, "AutoCAD图元", SnapShot, ClipStyle.AutoCADData)
                 Else
-                    ' Images and text are captured only while AllClip is 1. Otherwise only Fs
+                    ' Images and text are captured only while AllClip is 1. Otherwise only AcadClipFormat
                     ' content is recorded.
                     If AllClip = 1 Then
                         Dim SnapShot As Bitmap = Nothing
@@ -196,7 +196,7 @@ Public Class ClipBoardContent
                     ClipApi.GetClipBoard = True
                     Exit Sub
                 End If
-                If Clipboard.ContainsData(Fs) Then
+                If Clipboard.ContainsData(AcadClipFormat) Then
                     Dim SnapShot As Bitmap = Nothing
                     Try
 

@@ -34,7 +34,7 @@ Module CommonUse
     ''' <summary>
     ''' "AutoCAD.r" followed by the running AutoCAD major version number.
     ''' </summary>
-    Public Fs As String = "AutoCAD.r" & Autodesk.AutoCAD.ApplicationServices.Application.Version.Major
+    Public AcadClipFormat As String = "AutoCAD.r" & Autodesk.AutoCAD.ApplicationServices.Application.Version.Major
     Public AllClip As Int32 = 0
     Public SelSty As Int32 = 0
 End Module

@@ -158,7 +158,7 @@ Public Class ClipboardTests
             Dim uiThread = Ui(Function() Threading.Thread.CurrentThread), offUi = 0, onUi = 0
             Dim hook As ControlEventHandler = Sub(s, e) AddHandler e.Control.Invalidated, Sub() If Threading.Thread.CurrentThread Is uiThread Then onUi += 1 Else offUi += 1
             Ui(Sub() AddHandler p.FlowLayoutPanel1.ControlAdded, hook)
-            Dim drawing As New DataObject(CommonUse.Fs, "Line 0,0 1,1")
+            Dim drawing As New DataObject(CommonUse.AcadClipFormat, "Line 0,0 1,1")
             drawing.SetImage(New Bitmap(1600, 1200))
             copy(drawing)
             Drain()
