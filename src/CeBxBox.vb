@@ -118,34 +118,34 @@ End Sub
     Private Sub ClipLabel_DoubleClick(sender As Object, e As EventArgs) Handles Me.DoubleClick
 
         Try
-            Dim face As Editor = Application.DocumentManager.MdiActiveDocument.Editor
+            Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
 
             ' SelSty 0 replaces the current selection with ClipData. Any other value adds ClipData
             ' to an existing implied selection.
             If CommonUse.SelSty = 0 Then
-                face.SetImpliedSelection(ClipData)
-                If face.SelectImplied.Status <> PromptStatus.OK Then
+                ed.SetImpliedSelection(ClipData)
+                If ed.SelectImplied.Status <> PromptStatus.OK Then
                     ' If the stored ids are not accepted as a selection, the label removes itself.
                     Me.Dispose()
                 Else
-                    face.UpdateScreen()
+                    ed.UpdateScreen()
                 End If
             Else
-                If face.SelectImplied.Status = PromptStatus.OK Then
-                    Dim tempArray As Autodesk.AutoCAD.DatabaseServices.ObjectId() = face.SelectImplied.Value.GetObjectIds()
+                If ed.SelectImplied.Status = PromptStatus.OK Then
+                    Dim tempArray As Autodesk.AutoCAD.DatabaseServices.ObjectId() = ed.SelectImplied.Value.GetObjectIds()
                     Dim templist As New List(Of Autodesk.AutoCAD.DatabaseServices.ObjectId)
                     templist.AddRange(tempArray)
                     ' Ids that are already selected appear twice in the array passed on.
                     templist.AddRange(ClipData)
 
-                    face.SetImpliedSelection(templist.ToArray)
-                    face.UpdateScreen()
+                    ed.SetImpliedSelection(templist.ToArray)
+                    ed.UpdateScreen()
                 Else
-                    face.SetImpliedSelection(ClipData)
-                    If face.SelectImplied.Status <> PromptStatus.OK Then
+                    ed.SetImpliedSelection(ClipData)
+                    If ed.SelectImplied.Status <> PromptStatus.OK Then
                         Me.Dispose()
                     Else
-                        face.UpdateScreen()
+                        ed.UpdateScreen()
                     End If
 
                 End If

@@ -1,7 +1,7 @@
 Public Class ToolstripButtonWithCloseButton
     Inherits ToolStripButton
 #Region "字段定义"
-    Private Ts As Threading.Thread
+    Private DrawThread As Threading.Thread
     Dim MouseHeld, InCloseBox, ShowAni As Boolean
     Dim WW As Double
     Public HTextS As String
@@ -235,9 +235,9 @@ Public Class ToolstripButtonWithCloseButton
             If IsInCloseRegion(e.Location) Then
                 MouseHeld = True
                 Try
-                    Ts = New System.Threading.Thread(AddressOf Drawme)
-                    Ts.IsBackground = True
-                    Ts.Start()
+                    DrawThread = New System.Threading.Thread(AddressOf Drawme)
+                    DrawThread.IsBackground = True
+                    DrawThread.Start()
 
                 Catch ex As Exception
 
@@ -270,7 +270,7 @@ Public Class ToolstripButtonWithCloseButton
             ' Clearing MouseHeld stops the Drawme loop even if Abort fails.
             MouseHeld = False
             Try
-                Ts.Abort()
+                DrawThread.Abort()
             Catch ex As Exception
 
             End Try
@@ -323,7 +323,7 @@ Public Class ToolstripButtonWithCloseButton
             InCloseBox = False
             MouseHeld = False
             Try
-                Ts.Abort()
+                DrawThread.Abort()
             Catch ex As Exception
 
             End Try
