@@ -33,7 +33,7 @@ Module MouseMenuMod
 
 #End Region
 
-    Public Sub SelectChange(ByVal sender As Object, ByVal e As System.EventArgs, Optional ByVal M As Boolean = True)
+    Public Sub SelectChange(ByVal sender As Object, ByVal e As System.EventArgs, Optional ByVal AtMouse As Boolean = True)
         ' While the menu is switched off, a window already shown is left as it is.
         If UseMM = False Then Exit Sub
         Try
@@ -63,7 +63,7 @@ Module MouseMenuMod
                             ' visible window stays in place.
                             If CurrentMM.Key = EntName Then
                                 If Not CurrentMM.Visible Then
-                                    CurrentMM.ReShow(Com.TP, M)
+                                    CurrentMM.ReShow(Com.TP, AtMouse)
                                 End If
                                 Exit Sub
                             Else
@@ -75,12 +75,12 @@ Module MouseMenuMod
 
                         If MMWindow.ContainsKey(EntName) Then
                             CurrentMM = MMWindow.Item(EntName)
-                            CurrentMM.ReShow(Com.TP, M)
+                            CurrentMM.ReShow(Com.TP, AtMouse)
                             Exit Sub
                         Else
                             MMWindow.Add(EntName, New MouseMenuWindow(EntName))
                             CurrentMM = MMWindow.Item(EntName)
-                            CurrentMM.ReShow(Com.TP, M)
+                            CurrentMM.ReShow(Com.TP, AtMouse)
                             Exit Sub
                         End If
 
@@ -98,7 +98,7 @@ Module MouseMenuMod
                                 Try
                                     If CurrentMM.Key = k Then
                                         If Not CurrentMM.Visible Then
-                                            CurrentMM.ReShow(Com.TP, M)
+                                            CurrentMM.ReShow(Com.TP, AtMouse)
                                         End If
                                         Exit Sub
                                     Else
@@ -110,12 +110,12 @@ Module MouseMenuMod
 
                                 If MMWindow.ContainsKey(k) Then
                                     CurrentMM = MMWindow.Item(k)
-                                    CurrentMM.ReShow(Com.TP, M)
+                                    CurrentMM.ReShow(Com.TP, AtMouse)
                                     Exit Sub
                                 Else
                                     MMWindow.Add(k, New MouseMenuWindow(k))
                                     CurrentMM = MMWindow.Item(k)
-                                    CurrentMM.ReShow(Com.TP, M)
+                                    CurrentMM.ReShow(Com.TP, AtMouse)
                                     Exit Sub
                                 End If
 
@@ -132,7 +132,7 @@ Module MouseMenuMod
                         Try
                             If CurrentMM.Key = EntName Then
                                 If Not CurrentMM.Visible Then
-                                    CurrentMM.ReShow(Com.TP, M)
+                                    CurrentMM.ReShow(Com.TP, AtMouse)
                                 End If
                                 Exit Sub
                             Else
@@ -144,11 +144,11 @@ Module MouseMenuMod
 
                         If MMWindow.ContainsKey(EntName) Then
                             CurrentMM = MMWindow.Item(EntName)
-                            CurrentMM.ReShow(Com.TP, M)
+                            CurrentMM.ReShow(Com.TP, AtMouse)
                         Else
                             MMWindow.Add(EntName, New MouseMenuWindow(EntName))
                             CurrentMM = MMWindow.Item(EntName)
-                            CurrentMM.ReShow(Com.TP, M)
+                            CurrentMM.ReShow(Com.TP, AtMouse)
                         End If
                         Exit Sub
                     End If

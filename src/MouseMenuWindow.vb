@@ -122,13 +122,13 @@ Public Class MouseMenuWindow
     End Sub
 
     ''' <summary>
-    ''' M为True时以当前鼠标位置为准并记入LastPoint，否则用上次的LastPoint。
+    ''' AtMouse为True时以当前鼠标位置为准并记入LastPoint，否则用上次的LastPoint。
     ''' 窗口按MMPos（0左上，1右上，2右下，3左下）放在离该点MM_Dis像素处，不出屏幕；
     ''' 不透明度为MM_Op%，MM_Ani时淡入。没有命令时不显示。
     ''' </summary>
-    Public Sub ReShow(ByVal panel As Control, Optional ByVal M As Boolean = True)
+    Public Sub ReShow(ByVal panel As Control, Optional ByVal AtMouse As Boolean = True)
         If Btns.Count = 0 Then Exit Sub
-        If M Then LastPoint = Control.MousePosition
+        If AtMouse Then LastPoint = Control.MousePosition
         Dim Off As Integer = MM_Dis
         Dim X, Y As Integer
         Select Case MMPos
